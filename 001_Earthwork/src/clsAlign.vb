@@ -699,7 +699,7 @@ Friend Class clsAlign
     ''' <param name="StationEQ"></param>
     ''' <returns></returns>
     ''' <remarks>When the actual station value cannot be determined, the raw station value returned will be zero</remarks>
-    Public Function GetRawStation(ByVal inAlg As Autodesk.AECC.Interop.Land.AeccAlignment, ByVal StationEQ As String, ByVal SectionID As Integer, Optional ByVal UseCAiCEFormatSection As Boolean = True) As Double
+    Public Function GetRawStation(ByVal inAlg As Autodesk.AECC.Interop.Land.AeccAlignment, ByVal StationEQ As String, Optional ByVal SectionID As Integer = 0, Optional ByVal UseCAiCEFormatSection As Boolean = True) As Double
 
         GetRawStation = 0#
         '--- Checked this against other proven functions, changes and revisions have been made

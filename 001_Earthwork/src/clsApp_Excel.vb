@@ -570,13 +570,13 @@ exit_Function:
                 ConvertColumnNumberToLetter = "Z"
                 Exit Function
             ElseIf iSub > 1 And iExtra = 0 Then
-                Extra = Chr$(64 + (iSub - 1))
+                Extra = Chr(64 + (iSub - 1))
                 ConvertColumnNumberToLetter = Extra & "Z"
                 Exit Function
             Else
-                Extra = Chr$(64 + iSub)
+                Extra = Chr(64 + iSub)
             End If
-            ConvertColumnNumberToLetter = Extra & Chr$(64 + iChar)
+            ConvertColumnNumberToLetter = Extra & Chr(64 + iChar)
         Catch ex As System.Exception
             myLog.WriteError(ex.Message, myClassName, myName)
         Finally

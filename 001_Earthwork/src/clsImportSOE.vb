@@ -23,7 +23,7 @@ Public Class clsImportSOE
         Try
             ' Attaches to the AutoCAD instance already running through COM. The Civil 3D object is
             ' then requested from it by ProgID.
-            acadApp = System.Runtime.InteropServices.Marshal.GetActiveObject(ACAD_PROG_ID)
+            acadApp = Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication
             aeccApp = acadApp.GetInterfaceObject(AECC_PROG_ID)
 
             ' if we returned without error then acad and autocad is running
@@ -53,7 +53,7 @@ Public Class clsImportSOE
 
         ' set global references to the acad and autocad applications
         Try
-            acadApp = System.Runtime.InteropServices.Marshal.GetActiveObject(ACAD_PROG_ID)
+            acadApp = Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication
             aeccApp = acadApp.GetInterfaceObject(AECC_PROG_ID)
 
             ' if we returned without error then acad and autocad is running
@@ -79,7 +79,7 @@ Public Class clsImportSOE
 
         ' set global references to the acad and autocad applications
         Try
-            acadApp = System.Runtime.InteropServices.Marshal.GetActiveObject(ACAD_PROG_ID)
+            acadApp = Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication
             aeccApp = acadApp.GetInterfaceObject(AECC_PROG_ID)
 
             ' if we returned without error then acad and autocad is running

@@ -1,0 +1,154 @@
+// Stand-in for AutoCAD's drawing database: a plain in-memory drawing read from a small XML
+// drawing file of the stand-in's own, not the real product or its file format.
+using System;
+using System.Collections.Generic;
+using System.Globalization;
+using System.Linq;
+using System.Xml.Linq;
+using Autodesk.Civil.DatabaseServices;
+
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public enum OpenMode { ForRead = 0, ForWrite = 1, ForNotify = 2 }
+
+    public struct Handle
+    {
+        public Handle(long value) { Value = value; }
+        public long Value { get; }
+        public override string ToString() => Value.ToString("X");
+    }
+
+    public struct ObjectId : IEquatable<ObjectId>
+    {
+        internal ObjectId(Database db, long handle) { Database = db; Number = handle; }
+        internal long Number { get; }
+        public Database Database { get; }
+        public static readonly ObjectId Null = default(ObjectId);
+        public bool IsNull => Database == null;
+        public bool IsValid => !IsNull && Database.Find(Number) != null;
+        public bool IsErased => IsNull || Database.Find(Number) == null;
+        public Handle Handle => new Handle(Number);
+        public DBObject GetObject(OpenMode mode) => Database.Find(Number) ?? throw new Runtime.Exception("eNullObjectId");
+        public bool Equals(ObjectId other) => Database == other.Database && Number == other.Number;
+        public override bool Equals(object obj) => obj is ObjectId o && Equals(o);
+        public override int GetHashCode() => Number.GetHashCode();
+        public static bool operator ==(ObjectId a, ObjectId b) => a.Equals(b);
+        public static bool operator !=(ObjectId a, ObjectId b) => !a.Equals(b);
+        public override string ToString() => "(" + Number + ")";
+    }
+
+    public class DBObject : IDisposable
+    {
+        public ObjectId ObjectId { get; internal set; }
+        public Handle Handle => ObjectId.Handle;
+        public Database Database => ObjectId.Database;
+        public bool IsErased { get; private set; }
+        public ObjectId OwnerId { get; internal set; }
+        public ObjectId ExtensionDictionary { get; internal set; }
+
+        public void Erase()
+        {
+            IsErased = true;
+            Database?.Remove(this);
+        }
+
+        public void UpgradeOpen() { }
+        public void DowngradeOpen() { }
+
+        public virtual void Dispose() { }
+    }
+
+    public static class HostApplicationServices
+    {
+        public static Database WorkingDatabase => ApplicationServices.Application.DocumentManager.MdiActiveDocument?.Database;
+    }
+
+    public class TransactionManager
+    {
+        internal TransactionManager(Database db) { this.db = db; }
+        private readonly Database db;
+        public Transaction StartTransaction() => new Transaction(db);
+        public Transaction TopTransaction { get; internal set; }
+    }
+
+    public class Transaction : IDisposable
+    {
+        private readonly Database db;
+        internal Transaction(Database db) { this.db = db; }
+
+        public DBObject GetObject(ObjectId id, OpenMode mode) => GetObject(id, mode, false, false);
+        public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased) => GetObject(id, mode, openErased, false);
+        public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased, bool forceOpenOnLockedLayer)
+        {
+            if (id.IsNull) throw new Runtime.Exception("eNullObjectId");
+            return id.GetObject(mode);
+        }
+
+        public void AddNewlyCreatedDBObject(DBObject obj, bool add) { }
+        public void Commit() { }
+        public void Abort() { }
+        public void Dispose() { }
+    }
+
+    public class Database : IDisposable
+    {
+        private readonly Dictionary<long, DBObject> objects = new Dictionary<long, DBObject>();
+        private long nextHandle = 0x100;
+
+        public Database()
+        {
+            TransactionManager = new TransactionManager(this);
+        }
+
+        public string Filename { get; private set; } = "";
+        public TransactionManager TransactionManager { get; }
+
+        internal void Add(DBObject obj)
+        {
+            obj.ObjectId = new ObjectId(this, nextHandle++);
+            objects.Add(obj.ObjectId.Number, obj);
+        }
+
+        internal void Remove(DBObject obj) => objects.Remove(obj.ObjectId.Number);
+
+        internal DBObject Find(long handle) => objects.TryGetValue(handle, out var o) ? o : null;
+
+        internal IEnumerable<T> All<T>() where T : DBObject => objects.Values.OfType<T>();
+
+        public ObjectId GetObjectId(bool createIfNotFound, Handle handle, int reserved)
+        {
+            if (Find(handle.Value) == null) throw new Runtime.Exception("eUnknownHandle");
+            return new ObjectId(this, handle.Value);
+        }
+
+        /// <summary>Reads a drawing of the stand-in's own XML format: alignments, with their
+        /// geometry as vertices, their station equations and their site.</summary>
+        public static Database Open(string fileName)
+        {
+            var db = new Database { Filename = System.IO.Path.GetFullPath(fileName) };
+            var root = XDocument.Load(fileName).Root;
+            foreach (var a in root.Elements("Alignment"))
+            {
+                var alg = new Autodesk.Civil.Land.DatabaseServices.Alignment
+                {
+                    Name = (string)a.Attribute("name"),
+                    SiteName = (string)a.Attribute("site") ?? "",
+                    StartingStation = Num(a, "start"),
+                    StationIndexIncrement = a.Attribute("stationIndexIncrement") == null ? 50 : Num(a, "stationIndexIncrement"),
+                };
+                alg.Vertices.AddRange(a.Elements("Vertex").Select(v => new[] { Num(v, "x"), Num(v, "y") }));
+                foreach (var e in a.Elements("Equation"))
+                    alg.Equations.Add(new StationEquationData(Num(e, "rawBack"), Num(e, "back"), Num(e, "ahead"),
+                        (string)e.Attribute("type") != "Decreasing"));
+                db.Add(alg);
+            }
+            return db;
+        }
+
+        private static double Num(XElement e, string name) =>
+            double.Parse((string)e.Attribute(name), CultureInfo.InvariantCulture);
+
+        // Disposing a document's database is a no-op: the drawing stays open in the host.
+        public void Dispose() { }
+    }
+}
