@@ -130,7 +130,7 @@ Public Class frmEarthworkExpress
             ' This marks the form as closing, as Cancel does.
             isClosing = True
 
-            EarthworkOwnsExcel = EarthworkDetail_End()
+            EarthworkOwnsExcel = EarthworkExpress_End()
             Exit Sub
         End If
 

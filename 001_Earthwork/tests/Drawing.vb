@@ -1,8 +1,8 @@
 Imports AcadHost
 
 ''' <summary>
-''' Test helper: loads the plug-in into the host example once, on the sample drawing, and starts
-''' commands as the host does.
+''' Test helper: loads the plug-in into the host example once, on the sample drawing, starts
+''' commands as the host does, and answers the message boxes they show.
 ''' </summary>
 Public Module Drawing
 
@@ -18,6 +18,17 @@ Public Module Drawing
         End Get
     End Property
 
+    Public Function DataFile(name As String) As String
+        Return Path.Combine(Path.GetDirectoryName(GetType(Drawing).Assembly.Location), "Data", name)
+    End Function
+
+    ''' <summary>A new empty folder for a test's output.</summary>
+    Public Function NewFolder() As String
+        Dim dir = Path.Combine(Path.GetTempPath(), "ewk-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Return dir
+    End Function
+
     ''' <summary>Runs a command and gives back the dialog that it opened.</summary>
     Public Function RunCommand(command As String) As Form
         If Not loaded Then
@@ -28,6 +39,33 @@ Public Module Drawing
         Host.RunCommand(command)
         Application.DoEvents()
         Return Application.OpenForms.Cast(Of Form).Last(Function(f) f.Visible)
+    End Function
+
+    ''' <summary>Runs an action, closing each message box it shows; gives back their texts.</summary>
+    Public Function Messages(action As Action) As List(Of String)
+        Dim seen As New List(Of String)
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick,
+            Sub()
+                For Each box In Application.OpenForms.Cast(Of Form).Where(Function(f) f.GetType().Name.Contains("MessageBox")).ToList()
+                    Dim text = box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                    seen.Add(If(text Is Nothing, box.Text, CStr(text.GetValue(box))))
+                    box.Close()
+                Next
+            End Sub
+        timer.Start()
+        Try
+            action()
+        Finally
+            timer.Stop()
+            timer.Dispose()
+        End Try
+        Return seen
+    End Function
+
+    ''' <summary>A control of a dialog by its name.</summary>
+    Public Function Find(Of T As Control)(dlg As Form, name As String) As T
+        Return CType(dlg.Controls.Find(name, True).Single(), T)
     End Function
 
 End Module
