@@ -3,7 +3,10 @@ Public Class frmEarthworkDetail
     Private Const AS_C3D_DLL As Boolean = True
 
     Public Function UpdateFromActiveFile() As Boolean
-
+        ' The report's alignment is looked up again in the drawing that is now active, whose
+        ' alignment of that name may have other stations.
+        UpdateFromActiveFile = Len(txtXML.Text) > 0
+        GetAlignmentInfo()
     End Function
 
     'Private declarations

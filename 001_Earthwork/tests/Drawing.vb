@@ -29,13 +29,17 @@ Public Module Drawing
         Return dir
     End Function
 
+    ''' <summary>Opens the sample drawing in the host and loads the plug-in, once.</summary>
+    Public Sub Load()
+        If loaded Then Return
+        Environment.SetEnvironmentVariable("TEMP", Path.GetTempPath())
+        Host.Load(Path.Combine(Root, "stubs", "Sample.dwg.xml"), GetType(clsImportSOE).Assembly.Location)
+        loaded = True
+    End Sub
+
     ''' <summary>Runs a command and gives back the dialog that it opened.</summary>
     Public Function RunCommand(command As String) As Form
-        If Not loaded Then
-            Environment.SetEnvironmentVariable("TEMP", Path.GetTempPath())
-            Host.Load(Path.Combine(Root, "stubs", "Sample.dwg.xml"), GetType(clsImportSOE).Assembly.Location)
-            loaded = True
-        End If
+        Load()
         Host.RunCommand(command)
         Application.DoEvents()
         Return Application.OpenForms.Cast(Of Form).Last(Function(f) f.Visible)
