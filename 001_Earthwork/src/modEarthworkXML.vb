@@ -377,13 +377,13 @@ Module modEarthworkXML
                             .AllStations = True
                             .xlSheetName = arrEarthworkWorksheets(xSheet)
                             .StartingRow = 6
-                            .StartingStation = appXL.GetCellValue(colDetail.cStation & .StartingRow.ToString)
                             If appXL.SetWorksheet(arrEarthworkWorksheets(xSheet)) = False Then
                                 strMessage = "Cannot activate worksheet: " & arrEarthworkWorksheets(xSheet) & " in file: " & xlFileName
                                 MsgBox(strMessage, MsgBoxStyle.Exclamation, myName)
                                 myLog.WriteError(strMessage, MY_MOD_NAME, myName)
                                 Exit Function
                             End If
+                            .StartingStation = appXL.GetCellValue(colDetail.cStation & .StartingRow.ToString)
                             appXL.LastCellsWithData(r, lastRow)
                             ' The detail block ends at the row above the first empty cell in
                             ' column B, searched from row 6 and bounded by r. A blank row inside
@@ -410,13 +410,13 @@ Module modEarthworkXML
                             .AllStations = True
                             .xlSheetName = arrEarthworkWorksheets(xSheet)
                             .StartingRow = 6
-                            .StartingStation = appXL.GetCellValue(colDetail.cStation & .StartingRow.ToString)
                             If appXL.SetWorksheet(arrEarthworkWorksheets(xSheet)) = False Then
                                 strMessage = "Cannot activate worksheet: " & arrEarthworkWorksheets(xSheet) & " in file: " & xlFileName
                                 MsgBox(strMessage, MsgBoxStyle.Exclamation, myName)
                                 myLog.WriteError(strMessage, MY_MOD_NAME, myName)
                                 Exit Function
                             End If
+                            .StartingStation = appXL.GetCellValue(colDetail.cStation & .StartingRow.ToString)
                             appXL.LastCellsWithData(r, lastRow)
                             lastRow = appXL.FindValueInColumn("", "B", .StartingRow, r)
                             .EndingRow = lastRow - 1

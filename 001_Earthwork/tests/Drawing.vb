@@ -67,6 +67,20 @@ Public Module Drawing
         Return seen
     End Function
 
+    ''' <summary>Fills the EarthworkExpress dialog with reports and an output file, clicks Create
+    ''' and gives back the messages shown; the dialog is cancelled if it is still open.</summary>
+    Public Function Express(output As String, reports As String(), Optional factor As String = "1") As List(Of String)
+        Dim dlg = RunCommand("EarthworkExpress")
+        Find(Of ListBox)(dlg, "listXML").Items.AddRange(reports.Select(AddressOf DataFile).ToArray())
+        Find(Of TextBox)(dlg, "txtReportFileName").Text = output
+        Find(Of TextBox)(dlg, "txtCut").Text = factor
+        Find(Of CheckBox)(dlg, "ckAutoOpen").Checked = False
+        Find(Of RadioButton)(dlg, "radSeparate").Checked = True
+        Dim shown = Messages(Sub() Find(Of Button)(dlg, "btnCreate").PerformClick())
+        If Not dlg.IsDisposed Then Find(Of Button)(dlg, "btnCancel").PerformClick()
+        Return shown
+    End Function
+
     ''' <summary>A control of a dialog by its name.</summary>
     Public Function Find(Of T As Control)(dlg As Form, name As String) As T
         Return CType(dlg.Controls.Find(name, True).Single(), T)

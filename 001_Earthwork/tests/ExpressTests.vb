@@ -7,24 +7,10 @@ Imports ClosedXML.Excel
 ''' </summary>
 Public Class ExpressTests
 
-    Private Function Express(folder As String, fileName As String, Optional factor As String = "1") As List(Of String)
-        Dim dlg = Drawing.RunCommand("EarthworkExpress")
-        Dim list = Find(Of ListBox)(dlg, "listXML")
-        list.Items.Add(DataFile("ReportA.xml"))
-        list.Items.Add(DataFile("ReportB.xml"))
-        Find(Of TextBox)(dlg, "txtReportFileName").Text = If(fileName = "", "", Path.Combine(folder, fileName))
-        Find(Of TextBox)(dlg, "txtCut").Text = factor
-        Find(Of CheckBox)(dlg, "ckAutoOpen").Checked = False
-        Find(Of RadioButton)(dlg, "radSeparate").Checked = True
-        Dim shown = Messages(Sub() Find(Of Button)(dlg, "btnCreate").PerformClick())
-        If Not dlg.IsDisposed Then Find(Of Button)(dlg, "btnCancel").PerformClick()
-        Return shown
-    End Function
-
     <Fact>
     Public Sub CreateWritesDetailSheetsAndSummary()
         Dim folder = NewFolder()
-        Dim shown = Express(folder, "Earthwork.xlsx")
+        Dim shown = Express(Path.Combine(folder, "Earthwork.xlsx"), {"ReportA.xml", "ReportB.xml"})
         Assert.Empty(shown)
         Assert.True(Application.OpenForms.Count = 0, "the command ends")
 
@@ -59,8 +45,8 @@ Public Class ExpressTests
     <Fact>
     Public Sub EmptyOutputNameAndNonNumericFactorAreRefused()
         Dim folder = NewFolder()
-        Assert.Equal({"No Output Earthwork Spreadsheet file name entered"}, Express(folder, ""))
-        Assert.Equal({"Cut expansion factor must be a number"}, Express(folder, "E.xlsx", "x"))
+        Assert.Equal({"No Output Earthwork Spreadsheet file name entered"}, Express("", {"ReportA.xml"}))
+        Assert.Equal({"Cut expansion factor must be a number"}, Express(Path.Combine(folder, "E.xlsx"), {"ReportA.xml"}, "x"))
         Assert.Empty(Directory.GetFiles(folder))
     End Sub
 
