@@ -18,7 +18,6 @@ using Autodesk.AutoCAD.Geometry;
 using Autodesk.Civil.DatabaseServices;
 using Autodesk.Civil;
 
-using multiSelect;
 
 using Application = Autodesk.AutoCAD.ApplicationServices.Core.Application;
 

@@ -24,7 +24,7 @@ namespace Autodesk.Civil.DatabaseServices
         public bool Increasing { get; }
     }
 
-    public class Alignment : Entity
+    public partial class Alignment : Entity
     {
         private object com;
         public string Name { get; set; }
@@ -74,7 +74,7 @@ namespace Autodesk.Civil.DatabaseServices
             return false;
         }
 
-        /// <summary>The raw station and signed offset (left positive) of a plan point, from its
+        /// <summary>The raw station and signed offset (right positive) of a plan point, from its
         /// nearest point on the centerline.</summary>
         internal void StationOffsetOf(double px, double py, out double station, out double offset)
         {
@@ -91,7 +91,7 @@ namespace Autodesk.Civil.DatabaseServices
                 {
                     best = d;
                     station = StartingStation + along + t;
-                    offset = ux * (py - a[1]) - uy * (px - a[0]);
+                    offset = uy * (px - a[0]) - ux * (py - a[1]);
                 }
                 along += seg;
             }

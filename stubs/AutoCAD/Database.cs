@@ -27,6 +27,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public bool IsNull => Database == null;
         public bool IsValid => !IsNull && Database.Find(Number) != null;
         public bool IsErased => IsNull || Database.Find(Number) == null;
+        public bool IsEffectivelyErased => IsErased;
         public Handle Handle => new Handle(Number);
         public DBObject GetObject(OpenMode mode) => Database.Find(Number) ?? throw new Runtime.Exception("eNullObjectId");
         public bool Equals(ObjectId other) => Database == other.Database && Number == other.Number;
@@ -90,6 +91,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public void Dispose() { }
     }
 
+    internal interface IVertexOwner
+    {
+        IEnumerable<DBObject> VertexObjects { get; }
+    }
+
     public class Database : IDisposable
     {
         private readonly Dictionary<long, DBObject> objects = new Dictionary<long, DBObject>();
@@ -98,7 +104,22 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Database()
         {
             TransactionManager = new TransactionManager(this);
+            var nod = new DBDictionary();
+            Add(nod);
+            NamedObjectsDictionaryId = nod.ObjectId;
+            var layers = new LayerTable();
+            Add(layers);
+            LayerTableId = layers.ObjectId;
+            layers.Add(new LayerTableRecord { Name = "0" });
+            var blocks = new BlockTable();
+            Add(blocks);
+            BlockTableId = blocks.ObjectId;
+            blocks.Add(new BlockTableRecord { Name = BlockTableRecord.ModelSpace });
         }
+
+        public ObjectId NamedObjectsDictionaryId { get; }
+        public ObjectId LayerTableId { get; }
+        public ObjectId BlockTableId { get; }
 
         public string Filename { get; private set; } = "";
         public TransactionManager TransactionManager { get; }
@@ -107,6 +128,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             obj.ObjectId = new ObjectId(this, nextHandle++);
             objects.Add(obj.ObjectId.Number, obj);
+            if (obj is IVertexOwner owner)
+                foreach (var vertex in owner.VertexObjects) Add(vertex);
         }
 
         internal void Remove(DBObject obj) => objects.Remove(obj.ObjectId.Number);
@@ -121,12 +144,17 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return new ObjectId(this, handle.Value);
         }
 
-        /// <summary>Reads a drawing of the stand-in's own XML format: alignments, with their
-        /// geometry as vertices, their station equations and their site.</summary>
+        /// <summary>Reads a drawing of the stand-in's own XML format: layers, surface styles and
+        /// alignments, with their geometry as vertices, their station equations and their site.</summary>
         public static Database Open(string fileName)
         {
             var db = new Database { Filename = System.IO.Path.GetFullPath(fileName) };
             var root = XDocument.Load(fileName).Root;
+            var layers = (LayerTable)db.Find(db.LayerTableId.Number);
+            foreach (var l in root.Elements("Layer"))
+                layers.Add(new LayerTableRecord { Name = (string)l.Attribute("name") });
+            foreach (var st in root.Elements("SurfaceStyle"))
+                db.Add(new Autodesk.Civil.DatabaseServices.Styles.SurfaceStyle { Name = (string)st.Attribute("name") });
             foreach (var a in root.Elements("Alignment"))
             {
                 var alg = new Autodesk.Civil.Land.DatabaseServices.Alignment

@@ -131,5 +131,9 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
     public static class Application
     {
         public static DocumentCollection DocumentManager => ApplicationServices.Application.DocumentManager;
+
+        /// <summary>Shows a WPF window as a modal dialog of the host and gives its result.</summary>
+        public static bool? ShowModalWindow(object window) =>
+            (bool?)window.GetType().GetMethod("ShowDialog", Type.EmptyTypes).Invoke(window, null);
     }
 }

@@ -20,7 +20,7 @@ namespace AcadHost
         {
             AcadApp.DocumentManager.Open(drawing);
             plugin = Assembly.LoadFrom(pluginPath);
-            foreach (var type in plugin.GetTypes().Where(t => typeof(IExtensionApplication).IsAssignableFrom(t) && !t.IsAbstract))
+            foreach (var type in Types().Where(t => typeof(IExtensionApplication).IsAssignableFrom(t) && !t.IsAbstract))
             {
                 var app = (IExtensionApplication)Activator.CreateInstance(type);
                 app.Initialize();
@@ -28,10 +28,17 @@ namespace AcadHost
             }
         }
 
+        /// <summary>The plug-in's types that load here: those built on WPF do not under Mono.</summary>
+        private static IEnumerable<Type> Types()
+        {
+            try { return plugin.GetTypes(); }
+            catch (ReflectionTypeLoadException e) { return e.Types.Where(t => t != null); }
+        }
+
         /// <summary>Runs a CommandMethod command of the loaded plug-in, as typed at the command line.</summary>
         public static void RunCommand(string name)
         {
-            var method = plugin.GetTypes().SelectMany(t => t.GetMethods())
+            var method = Types().SelectMany(t => t.GetMethods())
                 .FirstOrDefault(m => m.GetCustomAttributes<CommandMethodAttribute>()
                     .Any(a => string.Equals(a.GlobalName, name, StringComparison.OrdinalIgnoreCase)))
                 ?? throw new ArgumentException("Unknown command: " + name);
