@@ -21,8 +21,8 @@ Public Class clsImportSOE
 
         ' set global references to the acad and autocad applications
         Try
-            ' Takes the running AutoCAD's COM application object from the managed API. The Civil 3D object is
-            ' then requested from it by ProgID.
+            ' Takes the running AutoCAD's COM application object from the managed API. The Civil 3D
+            ' object is then requested from it by ProgID.
             acadApp = Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication
             aeccApp = acadApp.GetInterfaceObject(AECC_PROG_ID)
 
