@@ -15,10 +15,6 @@ Public Class DetailTests
         dlg.GetType().GetMethod("OnLostFocus", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(xml, {EventArgs.Empty})
     End Sub
 
-    Private Shared Sub Cancel(dlg As Form)
-        If Not dlg.IsDisposed Then Find(Of Button)(dlg, "btnCancel").PerformClick()
-    End Sub
-
     <Fact>
     Public Sub CustomModeWritesOnlyTheTypedStationRange()
         Dim folder = NewFolder()

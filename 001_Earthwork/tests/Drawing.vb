@@ -77,9 +77,14 @@ Public Module Drawing
         Find(Of CheckBox)(dlg, "ckAutoOpen").Checked = False
         Find(Of RadioButton)(dlg, "radSeparate").Checked = True
         Dim shown = Messages(Sub() Find(Of Button)(dlg, "btnCreate").PerformClick())
-        If Not dlg.IsDisposed Then Find(Of Button)(dlg, "btnCancel").PerformClick()
+        Cancel(dlg)
         Return shown
     End Function
+
+    ''' <summary>Cancels a dialog that is still open, which ends its command.</summary>
+    Public Sub Cancel(dlg As Form)
+        If Not dlg.IsDisposed Then Find(Of Button)(dlg, "btnCancel").PerformClick()
+    End Sub
 
     ''' <summary>A control of a dialog by its name.</summary>
     Public Function Find(Of T As Control)(dlg As Form, name As String) As T

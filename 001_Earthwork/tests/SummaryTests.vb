@@ -28,10 +28,6 @@ Public Class SummaryTests
         Return Messages(Sub() Find(Of Button)(dlg, "btnCreate").PerformClick())
     End Function
 
-    Private Shared Sub Cancel(dlg As Form)
-        If Not dlg.IsDisposed Then Find(Of Button)(dlg, "btnCancel").PerformClick()
-    End Sub
-
     Private Shared Sub AssertRows(file As String, expected As Dictionary(Of String, Object))
         Using wb As New XLWorkbook(file)
             Dim ws = wb.Worksheet("EarthworkSummary")
