@@ -298,7 +298,6 @@ namespace ExcelStandIn
         /// <summary>The last used cell of the sheet (type 11, xlCellTypeLastCell).</summary>
         public Range SpecialCells(int type)
         {
-            var last = sheet.Sheet.LastCellUsed(XLCellsUsedOptions.Contents);
             int row = sheet.Sheet.LastRowUsed(XLCellsUsedOptions.Contents)?.RowNumber() ?? 1;
             int col = sheet.Sheet.LastColumnUsed(XLCellsUsedOptions.Contents)?.ColumnNumber() ?? 1;
             return new Range(sheet, sheet.Sheet.Range(row, col, row, col), false);
