@@ -63,6 +63,21 @@ Public Class SummaryTests
     End Sub
 
     <Fact>
+    Public Sub RebuiltSummaryKeepsNoRowsOfTheOldOne()
+        ' Express gives each report a division of its own, so the first summary has four divisions.
+        Dim folder = NewFolder()
+        Dim file = Path.Combine(folder, "Earthwork.xlsx")
+        Dim reportD = Path.Combine(folder, "ReportD.xml")
+        IO.File.Copy(DataFile("ReportC.xml"), reportD)
+        Assert.Empty(Express(file, {"ReportA.xml", "ReportB.xml", "ReportC.xml", reportD}))
+        Assert.Empty(Create(Summary(file, True, allToOne:=True)))
+        AssertRows(file, New Dictionary(Of String, Object) From {{"A8", "Division 1 Subtotal"}, {"D11", 46000 / 27}})
+        Using wb As New XLWorkbook(file)
+            Assert.Equal(12, wb.Worksheet("EarthworkSummary").LastRowUsed(XLCellsUsedOptions.Contents).RowNumber())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CustomModeWithTwoDivisions()
         Dim file = Workbook()
         Dim dlg = Summary(file, False, divisions:="2")

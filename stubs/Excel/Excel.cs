@@ -204,17 +204,22 @@ namespace ExcelStandIn
 
         public Range Columns(string columns) => new Range(this, Sheet.Range(columns.Contains(":") ? columns : columns + ":" + columns), false);
 
-        /// <summary>Pastes what Copy put on the clipboard at the selected cell.</summary>
+        /// <summary>Pastes what Copy put on the clipboard at the selected cell. The whole copied
+        /// area is written: where the copy is empty the target ends up empty.</summary>
         public void Paste()
         {
             var source = App.Clipboard ?? throw new COMException("Nothing to paste");
             var target = App.Selection?.Area.FirstCell() ?? Sheet.Cell(1, 1);
+            int row = target.Address.RowNumber, column = target.Address.ColumnNumber;
+            Sheet.Range(row, column,
+                Math.Min(XLHelper.MaxRowNumber, row + source.Area.RowCount() - 1),
+                Math.Min(XLHelper.MaxColumnNumber, column + source.Area.ColumnCount() - 1)).Clear();
             var used = source.UsedPart();
             if (used == null) return;
             var from = source.Area.FirstCell().Address;
             int dr = used.FirstCell().Address.RowNumber - from.RowNumber;
             int dc = used.FirstCell().Address.ColumnNumber - from.ColumnNumber;
-            used.CopyTo(Sheet.Cell(target.Address.RowNumber + dr, target.Address.ColumnNumber + dc));
+            used.CopyTo(Sheet.Cell(row + dr, column + dc));
         }
     }
 
