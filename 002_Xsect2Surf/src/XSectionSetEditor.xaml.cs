@@ -248,7 +248,7 @@ namespace Xsect2Surf
             }
             if (!string.IsNullOrEmpty(cboLayer.Text))
             {
-                oSectSet.layer = cboLayer.SelectedItem as string;
+                oSectSet.layer = cboLayer.Text;
             }
             if (!string.IsNullOrEmpty(surfName.Text))
             {
@@ -1011,7 +1011,7 @@ namespace Xsect2Surf
                 {
                     try
                     {
-                        tinId = myUtilities.createSurface(surfName.Text, cboStyle.SelectedItem as string, cboLayer.SelectedItem as string, surfDesc.Text);
+                        tinId = myUtilities.createSurface(surfName.Text, cboStyle.SelectedItem as string, cboLayer.Text, surfDesc.Text);
                     }
                     catch (Exception)
                     {
