@@ -67,7 +67,7 @@ Friend Class clsAlign
             ' Entry 0 is always dStart itself.
             dReturn(sectionUsed) = dStart
 
-            iCurrentStation = RoundStationString(iAlg, strStation, currentSection, stnInc, currentStation, sectionID)
+            iCurrentStation = RoundStationString(iAlg, dStart, currentSection, stnInc, currentStation, sectionID)
 
             strStation = currentStation
             currentSection = sectionID
@@ -118,9 +118,9 @@ Friend Class clsAlign
 
             Loop
 
-            ' The loop exits only once dMax is past dEnd, so dEnd is always appended as the last
-            ' entry.
-            If dMax <> dEnd Then
+            ' The loop exits only once dMax is past dEnd, so dEnd is appended as the last entry
+            ' unless the last step already landed on it.
+            If dReturn(sectionUsed) <> dEnd Then
                 sectionUsed = sectionUsed + 1
                 If sectionUsed > partitionCount Then
                     ReDim Preserve dReturn(sectionUsed)     '--- Just Add the last one on
@@ -462,7 +462,9 @@ Friend Class clsAlign
                     If Eq.Type = Land.AeccStationEquationType.aeccIncreasing Then
                         rStation = rStation + dPlaces
                     Else
-                        rStation = rStation - dPlaces
+                        ' Stations count down here, so the next station is the multiple below:
+                        ' 152.494 becomes 150, and 150 becomes 145.
+                        rStation = rStation - (dRoundOff - dPlaces Mod dRoundOff)
                     End If
 
                     '--- Get New Station
@@ -666,6 +668,8 @@ Friend Class clsAlign
                         eq1 = iEq.StationAhead
                         i = i + 1
                     Next
+                    ' Past the last equation the station lies in the last section, Count + 1.
+                    If SectionID = 0 Then SectionID = i
 
                 ' Stations in section 1 equal raw stations.
                 Case SectionID = 1
@@ -826,7 +830,9 @@ Friend Class clsAlign
                         '---  Increasing Section
                         step2 = sta2 + step1
                         If x > step2 Then
-                            retVal = CDbl(x + step1)
+                            ' Stations past the ahead station count up from the raw back station:
+                            ' back raw 500, ahead 1000, station 1120 gives raw 620.
+                            retVal = CDbl(x - step1)
 
                             Select Case True
                                 Case i = 0
@@ -848,9 +854,11 @@ Friend Class clsAlign
                         i = 1   '--- Continue
                     Else
                         '---  Decreasing Section
-                        step2 = sta2 - step1
+                        ' Stations below the ahead station count down from it: back raw 500,
+                        ' ahead 900, station 850 gives raw 550.
+                        step2 = sta2 + step1
                         If x < step2 Then
-                            retVal = CDbl(x - step1)
+                            retVal = CDbl(sta2 + delta - x)
 
                             Select Case True
                                 Case i = 0
@@ -947,8 +955,8 @@ Friend Class clsAlign
             dNewStation = dOffset + StartStation
             ' Rounded to two places and written by Double.ToString, which drops trailing zeros:
             ' 1200 gives "1200" and 1234.5 gives "1234.5". The "+" position is found from ".",
-            ' which ToString writes only under a culture whose decimal separator is a period.
-            Dim sStation As String = Math.Round(dNewStation, 2).ToString
+            ' so the number is written with a period whatever the current culture.
+            Dim sStation As String = Math.Round(dNewStation, 2).ToString(Globalization.CultureInfo.InvariantCulture)
 
             ' Metric puts "+" before the last three whole digits and imperial before the last two.
             ' Imperial 1234.5 gives "12+34.5", and 152.494 gives "1+52.49" and then "01+52.49".
@@ -1437,6 +1445,8 @@ Friend Class clsAlign
         Catch ex As Exception
 
         Finally
+            ' Ends the read-only transaction; the COM alignment stays valid without it.
+            If tx IsNot Nothing Then tx.Dispose()
             tx = Nothing
             myAlgObj = Nothing
             obj = Nothing

@@ -152,9 +152,8 @@ Public Class clsApp_Excel
                     'do nothing
                 Else
                     ' The workbook is saved before closing, so changes are written without a
-                    ' prompt. A failed save skips Quit but still releases the references in
-                    ' Finally.
-                    myXlBook.Save()
+                    ' prompt. A book opened read-only cannot be saved, so it is only closed.
+                    If Not myXlBook.ReadOnly Then myXlBook.Save()
                     myXlBook.Close()
                     myXlBook = Nothing
                 End If
@@ -168,8 +167,8 @@ Public Class clsApp_Excel
             myXlBook = Nothing
             myApp = Nothing
             '   Garbage Collection
-            System.GC.WaitForPendingFinalizers()
             System.GC.Collect()
+            System.GC.WaitForPendingFinalizers()
             myLog.CallStackPop()
         End Try
 
@@ -311,7 +310,8 @@ exit_IsRunning:
         myLog.CallStackPush(myClassName & "." & myName)
         Try
             If MyData.appIsOpen = False Then
-                If IsRunning(False, False) = False Then
+                ' The running instance is kept, so its active workbook can be read below.
+                If IsRunning(False, True) = False Then
                     GoTo exit_IsFileOpen
                 End If
             End If
@@ -362,7 +362,8 @@ exit_IsFileOpen:
                 Exit Sub
             End If
             If SaveFile Then
-                myXlBook.Save()
+                ' A book opened read-only cannot be saved, so it is only closed.
+                If Not myXlBook.ReadOnly Then myXlBook.Save()
                 myXlBook.Close()
             Else
                 ' SaveChanges:=False closes without saving and without asking.
@@ -559,7 +560,8 @@ exit_Function:
             If ColumnNumber <= 0 Then Exit Function
 
             ' For 28, iSub = 1 and iExtra = 2, giving "A" & "B" = "AB". Multiples of 26 have no
-            ' zero letter and are handled below: 26 gives "Z" and 52 gives "AZ".
+            ' zero letter and are handled below: 26 gives "Z" and 52 gives "AZ". The leading
+            ' letters name column iSub in turn, so 703 gives "AA" & "A" = "AAA".
             iSub = ColumnNumber \ 26
             iExtra = ColumnNumber Mod 26
             iChar = ColumnNumber Mod 26
@@ -570,11 +572,11 @@ exit_Function:
                 ConvertColumnNumberToLetter = "Z"
                 Exit Function
             ElseIf iSub > 1 And iExtra = 0 Then
-                Extra = Chr(64 + (iSub - 1))
+                Extra = ConvertColumnNumberToLetter(iSub - 1)
                 ConvertColumnNumberToLetter = Extra & "Z"
                 Exit Function
             Else
-                Extra = Chr(64 + iSub)
+                Extra = ConvertColumnNumberToLetter(iSub)
             End If
             ConvertColumnNumberToLetter = Extra & Chr(64 + iChar)
         Catch ex As System.Exception

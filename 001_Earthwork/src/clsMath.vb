@@ -197,16 +197,16 @@ Public Class clsMath
 
         Dim angleType As Boolean = True
 
-        If angleType = outAngle <= RAD_90 Then
+        If angleType = (outAngle <= RAD_90) Then
             ' NE
             bearingLabel_NorthSouth = "N"
             bearingLabel_EastWest = "E"
-        ElseIf angleType = outAngle <= RAD_180 Then
+        ElseIf angleType = (outAngle <= RAD_180) Then
             ' SE
             bearingLabel_NorthSouth = "S"
             bearingLabel_EastWest = "E"
             outAngle = RAD_180 - outAngle
-        ElseIf angleType = outAngle <= RAD_270 Then
+        ElseIf angleType = (outAngle <= RAD_270) Then
             ' SW
             bearingLabel_NorthSouth = "S"
             bearingLabel_EastWest = "W"
@@ -623,11 +623,13 @@ Public Class clsMath
 
         LineMagnitude = (RX * RX) + (RY * RY) + (RZ * RZ)
 
-        A = (RX * TestPt.X) + (RY * TestPt.Y) + (RZ * TestPt.Z)
+        ' B is the length of the point's offset from LineStart along the line, so the distance is
+        ' the other side of the right triangle whose hypotenuse is that offset.
+        A = (RX * (TestPt.X - LineStart.X)) + (RY * (TestPt.Y - LineStart.Y)) + (RZ * (TestPt.Z - LineStart.Z))
 
-        B = A / Math.Sqrt((TestPt.X * TestPt.X) + (TestPt.Y * TestPt.Y) + (TestPt.Z * TestPt.Z))
+        B = A / Math.Sqrt(LineMagnitude)
 
-        DistancePointToLine3D = Math.Sqrt(LineMagnitude - (B * B))
+        DistancePointToLine3D = Math.Sqrt((DistanceBetweenPoints3D(TestPt, LineStart) ^ 2) - (B * B))
     End Function
 
     ''' <summary>
@@ -660,21 +662,25 @@ Public Class clsMath
         Dim xa As Double
         Dim ya As Double
         Dim za As Double
+        ' The directions of the two lines, from each start to its end.
+        Dim Dir1 As pt3D = VectorSubract3D(Line1_Start, Line1_End)
+        Dim Dir2 As pt3D = VectorSubract3D(Line2_Start, Line2_End)
 
-        LenLine1 = Math.Sqrt((Line2_Start.X * Line2_Start.X) + (Line2_Start.Y * Line2_Start.Y) + (Line2_Start.Z * Line2_Start.Z))
-        LenLine2 = Math.Sqrt((Line2_End.X * Line2_End.X) + (Line2_End.Y * Line2_End.Y) + (Line2_End.Z * Line2_End.Z))
+        LenLine1 = Math.Sqrt((Dir1.X * Dir1.X) + (Dir1.Y * Dir1.Y) + (Dir1.Z * Dir1.Z))
+        LenLine2 = Math.Sqrt((Dir2.X * Dir2.X) + (Dir2.Y * Dir2.Y) + (Dir2.Z * Dir2.Z))
 
-        DotProd = ((Line2_Start.X * Line2_End.X) + (Line2_Start.Y * Line2_End.Y) + (Line2_Start.Z * Line2_End.Z))
+        DotProd = ((Dir1.X * Dir2.X) + (Dir1.Y * Dir2.Y) + (Dir1.Z * Dir2.Z))
 
-        If (DotProd = (LenLine1 * LenLine2)) Then 'The Lines are parallel
+        If (Math.Abs(DotProd) = (LenLine1 * LenLine2)) Then 'The Lines are parallel
             DistanceLineToLine = DistancePointToLine3D(Line2_End, Line1_Start, Line1_End)
         Else 'The Lines aren't parallel
             '    to find the distance we need to find the line
             '    that is perpendicular to both
 
-            Call VectorCrossProduct(xa, ya, za, Line2_Start.X, Line2_Start.Y, Line2_Start.Z, Line2_End.X, Line2_End.Y, Line2_End.Z)
+            Call VectorCrossProduct(xa, ya, za, Dir1.X, Dir1.Y, Dir1.Z, Dir2.X, Dir2.Y, Dir2.Z)
 
-            DistanceLineToLine = DistancePointToPlane(Line1_Start.X, Line1_Start.Y, Line1_Start.Z, Line1_End.X, Line1_End.Y, Line1_End.Z, xa, ya, za)
+            ' The distance from line 2 to the plane through line 1 that is parallel to both.
+            DistanceLineToLine = DistancePointToPlane(Line1_Start.X, Line1_Start.Y, Line1_Start.Z, Line2_Start.X, Line2_Start.Y, Line2_Start.Z, xa, ya, za)
 
         End If
 
@@ -742,9 +748,9 @@ Public Class clsMath
     End Function
 
     Public Function VectorCrossProduct3D(ByVal Vector1 As pt3D, ByVal Vector2 As pt3D) As pt3D
-        VectorCrossProduct3D.X = Vector1.Y * (Vector2.Z - Vector1.Z) * Vector2.Y
-        VectorCrossProduct3D.Y = Vector1.Z * (Vector2.X - Vector1.X) * Vector2.Z
-        VectorCrossProduct3D.Z = Vector1.X * (Vector2.Y - Vector1.Y) * Vector2.X
+        VectorCrossProduct3D.X = (Vector1.Y * Vector2.Z) - (Vector1.Z * Vector2.Y)
+        VectorCrossProduct3D.Y = (Vector1.Z * Vector2.X) - (Vector1.X * Vector2.Z)
+        VectorCrossProduct3D.Z = (Vector1.X * Vector2.Y) - (Vector1.Y * Vector2.X)
     End Function
 
     ''' <summary>
@@ -840,11 +846,11 @@ Public Class clsMath
         'Compute the area
         Select Case Coord
             Case 1  'X axis
-                TotalArea = TotalArea * (NormLength / (2 * ProjectionA))
+                TotalArea = TotalArea * (NormLength / ProjectionA)
             Case 2  'Y axis
-                TotalArea = TotalArea * (NormLength / (2 * ProjectionB))
+                TotalArea = TotalArea * (NormLength / ProjectionB)
             Case Else  'Z axis
-                TotalArea = TotalArea * (NormLength / (2 * ProjectionC))
+                TotalArea = TotalArea * (NormLength / ProjectionC)
         End Select
 
         AreaPolygon3D = TotalArea
@@ -862,7 +868,7 @@ Public Class clsMath
 
         ' Add the individual triangle areas to the total.
         Min = LBound(points)
-        Max = UBound(points) - 2
+        Max = UBound(points) - 1
 
         For i = Min To Max
             TotalArea = TotalArea + ((((points(i + 1).X - points(i).X) * (points(i + 1).Y + points(i).Y)) / 2.0))
@@ -883,7 +889,7 @@ Public Class clsMath
 
         ' Add the individual triangle areas to the total.
         Min = LBound(points)
-        Max = UBound(points) - 2
+        Max = UBound(points) - 1
 
         For i = Min To Max
             TotalArea = TotalArea + ((((points(i + 1).X - points(i).X) * (points(i + 1).Y + points(i).Y)) / 2.0))
@@ -1031,7 +1037,7 @@ Public Class clsMath
         If Math.Abs(Value) <> 1 Then
             ASec = PId2 - Math.Atan((1 / Value) / Math.Sqrt(1 - (1 / (Value * Value))))
         Else
-            ASec = PIx1 * Math.Sign(Value)
+            ASec = PId2 * (1 - Math.Sign(Value))
         End If
     End Function
 

@@ -31,7 +31,7 @@ Public Class clsOutput
     Private tsIn As StreamReader = Nothing
     Private tsOut As StreamWriter = Nothing
     ''' <summary>
-    ''' One flag covers both the reader and the writer, so closing either one clears it.
+    ''' One flag covers both the reader and the writer: it stays set while either one is open.
     ''' </summary>
     Private tsIsOpen As Boolean
     Public Sub New()
@@ -44,26 +44,26 @@ Public Class clsOutput
     Friend Function CloseTextFile_ForWrite() As Boolean
         Dim retVal As Boolean = False
         Try
-            If tsIsOpen Then tsOut.Close()
+            If tsOut IsNot Nothing Then tsOut.Close()
             retVal = True
         Catch ex As Exception
             ' ignore any errors
         Finally
-            tsIsOpen = False
             tsOut = Nothing
+            tsIsOpen = tsIn IsNot Nothing
         End Try
         Return retVal
     End Function
     Friend Function CloseTextFile_ForRead() As Boolean
         Dim retVal As Boolean = False
         Try
-            If tsIsOpen Then tsIn.Close()
+            If tsIn IsNot Nothing Then tsIn.Close()
             retVal = True
         Catch ex As Exception
             ' ignore any errors
         Finally
-            tsIsOpen = False
             tsIn = Nothing
+            tsIsOpen = tsOut IsNot Nothing
         End Try
         Return retVal
     End Function
@@ -203,7 +203,7 @@ Public Class clsOutput
                 " width=" & reportTable.TableWidth.ToString & ">"
             tsOut.WriteLine(s)
             For n = LBound(strColHeaders) To UBound(strColHeaders)
-                tsOut.WriteLine(vbTab & vbTab & "<th align=""top"" align=""left"">")
+                tsOut.WriteLine(vbTab & vbTab & "<th valign=""top"" align=""left"">")
                 s = vbTab & vbTab & vbTab
                 If Len(strColHeaders(n)) = 0 Then
                     s = s & "&nbsp;"
@@ -319,7 +319,7 @@ Public Class clsOutput
         If tsOut Is Nothing Then Exit Function
         Try
             If AddQuotes Then
-                tsOut.WriteLine(Chr(DBL_QUOTE) & strLine & Chr(DBL_QUOTE))
+                tsOut.WriteLine(Chr(DBL_QUOTE) & Replace(strLine, Chr(DBL_QUOTE), Chr(DBL_QUOTE) & Chr(DBL_QUOTE)) & Chr(DBL_QUOTE))
             Else
                 tsOut.WriteLine(strLine)
             End If
@@ -332,7 +332,7 @@ Public Class clsOutput
         If tsOut Is Nothing Then Exit Function
         Try
             ' Only the title is quoted. The user name and date follow a comma as a second field.
-            tsOut.WriteLine(Chr(DBL_QUOTE) & docTitle & Chr(DBL_QUOTE))
+            tsOut.WriteLine(Chr(DBL_QUOTE) & Replace(docTitle, Chr(DBL_QUOTE), Chr(DBL_QUOTE) & Chr(DBL_QUOTE)) & Chr(DBL_QUOTE))
             tsOut.WriteLine("Highway Agency Report")
             tsOut.WriteLine("Created by," & Environment.UserName)
             tsOut.WriteLine("Created on," & Now.ToShortDateString)
@@ -360,8 +360,10 @@ Public Class clsOutput
                 q1 = ""
                 q2 = ","
             End If
+            ' Inside quotes a quote is doubled; without quotes q1 is empty and Replace leaves the
+            ' field as it is.
             For n = LBound(strRowData) To UBound(strRowData)
-                s = s & q1 & strRowData(n) & q2
+                s = s & q1 & Replace(strRowData(n), q1, q1 & q1) & q2
             Next
             ' Drops the comma left after the last field.
             s = Left(s, Len(s) - 1)
@@ -423,7 +425,7 @@ Public Class clsOutput
         result = Replace(iStr, "&", "&amp;")
         result = Replace(result, ">", "&gt;")
         result = Replace(result, "<", "&lt;")
-        result = Replace(result, "™", "&#153") ' &trade;
+        result = Replace(result, "™", "&#153;") ' &trade;
         result = Replace(result, "©", "&copy;")
         result = Replace(result, "®", "&reg;")
         ' A CRLF becomes a paragraph break, which only holds together when the text is already
@@ -456,9 +458,11 @@ Public Class clsOutput
     ' dispose methods
     Protected Overridable Overloads Sub Dispose _
       (ByVal disposing As Boolean)
-        ' Only drops the references. Call CloseTextFile_ForWrite before Dispose so buffered output
-        ' reaches the file.
+        ' Closes what is still open, so buffered output reaches the file, then drops the
+        ' references.
         If Not Me.disposedValue Then
+            CloseTextFile_ForRead()
+            CloseTextFile_ForWrite()
             tsIn = Nothing
             tsOut = Nothing
         End If

@@ -249,10 +249,12 @@ Module modEarthworkXML
                         Exit Function
                     End If
                 End If
-                If .OpenFile(xlFileName) = False Then
+                ' The book is written and saved, so it is opened for writing.
+                If .OpenFile(xlFileName, False) = False Then
                     strMessage = "Cannot open Microsoft Excel spreadsheet file: " & xlFileName
                     MsgBox(strMessage, MsgBoxStyle.Exclamation, myName)
                     myLog.WriteError(strMessage, MY_MOD_NAME, myName)
+                    .AppStop()
                     Exit Function
                 End If
                 If .WorksheetExists(xlSheetName) = False Then
@@ -313,6 +315,7 @@ Module modEarthworkXML
                     strMessage = "Cannot open Microsoft Excel spreadsheet file: " & xlFileName
                     MsgBox(strMessage, MsgBoxStyle.Exclamation, myName)
                     myLog.WriteError(strMessage, MY_MOD_NAME, myName)
+                    .AppStop()
                     Exit Function
                 End If
                 lastWorksheet = .GetWorksheetNames(arrWorksheets)
@@ -321,6 +324,8 @@ Module modEarthworkXML
                 strMessage = "No Worksheets in Microsoft Excel spreadsheet file: " & xlFileName
                 MsgBox(strMessage, MsgBoxStyle.Exclamation, myName)
                 myLog.WriteError(strMessage, MY_MOD_NAME, myName)
+                appXL.CloseFile(False)
+                appXL.AppStop()
                 Exit Function
             End If
             Dim lb As Integer
@@ -351,6 +356,8 @@ Module modEarthworkXML
                 strMessage = "No Earthwork Detail Worksheets found in Microsoft Excel spreadsheet file: " & xlFileName
                 MsgBox(strMessage, MsgBoxStyle.Exclamation, myName)
                 myLog.WriteError(strMessage, MY_MOD_NAME, myName)
+                appXL.CloseFile(False)
+                appXL.AppStop()
                 Exit Function
             End If
             ReDim Preserve arrEarthworkWorksheets(0 To worksheetCount)
@@ -381,6 +388,8 @@ Module modEarthworkXML
                                 strMessage = "Cannot activate worksheet: " & arrEarthworkWorksheets(xSheet) & " in file: " & xlFileName
                                 MsgBox(strMessage, MsgBoxStyle.Exclamation, myName)
                                 myLog.WriteError(strMessage, MY_MOD_NAME, myName)
+                                appXL.CloseFile(False)
+                                appXL.AppStop()
                                 Exit Function
                             End If
                             .StartingStation = appXL.GetCellValue(colDetail.cStation & .StartingRow.ToString)
@@ -414,6 +423,8 @@ Module modEarthworkXML
                                 strMessage = "Cannot activate worksheet: " & arrEarthworkWorksheets(xSheet) & " in file: " & xlFileName
                                 MsgBox(strMessage, MsgBoxStyle.Exclamation, myName)
                                 myLog.WriteError(strMessage, MY_MOD_NAME, myName)
+                                appXL.CloseFile(False)
+                                appXL.AppStop()
                                 Exit Function
                             End If
                             .StartingStation = appXL.GetCellValue(colDetail.cStation & .StartingRow.ToString)
@@ -487,10 +498,12 @@ Module modEarthworkXML
                         Exit Function
                     End If
                 End If
-                If .OpenFile(xlFileName) = False Then
+                ' The book is written and saved, so it is opened for writing.
+                If .OpenFile(xlFileName, False) = False Then
                     strMessage = "Cannot open Microsoft Excel spreadsheet file: " & xlFileName
                     MsgBox(strMessage, MsgBoxStyle.Exclamation, myName)
                     myLog.WriteError(strMessage, MY_MOD_NAME, myName)
+                    .AppStop()
                     Exit Function
                 End If
                 If .WorksheetExists(ewkDivisions.xlSheetName) = False Then

@@ -2,7 +2,8 @@ Imports System.Xml
 
 ''' <summary>
 ''' The rules under the detail sheets: material areas taken from a cross section, the station
-''' range filter, the station text, and a report that lacks its Alignment node.
+''' range filter, the station text, the CSV output, stopping Excel, and a report that lacks its
+''' Alignment node.
 ''' </summary>
 Public Class DetailRulesTests
 
@@ -67,6 +68,32 @@ Public Class DetailRulesTests
         Assert.Equal("12+34.56", cEarthwwork.OffsetToStationFormat(1234.56))
         Assert.Equal("11+00(2)", cEarthwwork.OffsetToStationFormat(1100, 0, True, 2))
         Assert.Equal("", cEarthwwork.OffsetToStationFormat(-1))
+    End Sub
+
+    <Fact>
+    Public Sub ClosingTheReaderLeavesTheWriterToFinish()
+        Dim folder = NewFolder()
+        Dim source = Path.Combine(folder, "in.csv")
+        File.WriteAllText(source, "x")
+        Dim output As New clsOutput
+        Assert.True(output.OpenTextFile_ForWrite(Path.Combine(folder, "out.csv")))
+        Assert.True(output.OpenTextFile_ForRead(source))
+        Assert.True(output.CSV_WriteTableRow({"a", "b"}, False))
+        output.CloseTextFile_ForRead()
+        Assert.True(output.IsOpen)
+        output.CloseTextFile_ForWrite()
+        Assert.Equal({"a,b"}, File.ReadAllLines(Path.Combine(folder, "out.csv")))
+    End Sub
+
+    <Fact>
+    Public Sub StoppingExcelClosesABookOpenedReadOnly()
+        Dim book = Path.Combine(NewFolder(), "E.xlsx")
+        File.Copy(xlTemplateName, book)
+        Assert.True(appXL.AppStart())
+        Assert.True(appXL.OpenFile(book))
+        Dim app = appXL.objApplication
+        Assert.True(appXL.AppStop())
+        Assert.Equal(0, app.Workbooks.Count)
     End Sub
 
     <Fact>

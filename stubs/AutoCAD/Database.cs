@@ -68,8 +68,19 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         internal TransactionManager(Database db) { this.db = db; }
         private readonly Database db;
-        public Transaction StartTransaction() => new Transaction(db);
-        public Transaction TopTransaction { get; internal set; }
+        internal readonly List<Transaction> Active = new List<Transaction>();
+
+        /// <summary>Starts a transaction, which stays open until it is committed, aborted or
+        /// disposed.</summary>
+        public Transaction StartTransaction()
+        {
+            var tr = new Transaction(db);
+            Active.Add(tr);
+            return tr;
+        }
+
+        /// <summary>The innermost open transaction, or null.</summary>
+        public Transaction TopTransaction => Active.Count > 0 ? Active[Active.Count - 1] : null;
     }
 
     public class Transaction : IDisposable
@@ -86,9 +97,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         public void AddNewlyCreatedDBObject(DBObject obj, bool add) { }
-        public void Commit() { }
-        public void Abort() { }
-        public void Dispose() { }
+        public void Commit() => db.TransactionManager.Active.Remove(this);
+        public void Abort() => db.TransactionManager.Active.Remove(this);
+        public void Dispose() => db.TransactionManager.Active.Remove(this);
     }
 
     internal interface IVertexOwner

@@ -88,7 +88,12 @@ namespace ExcelStandIn
         public Worksheet ActiveSheet => Active;
         internal ExcelApplication App => app;
 
-        public void Save() => Book.SaveAs(FullName);
+        /// <summary>Writes the file; a book opened read-only is refused, as in Excel.</summary>
+        public void Save()
+        {
+            if (ReadOnly) throw new COMException(Name + " is read-only");
+            Book.SaveAs(FullName);
+        }
 
         /// <summary>Saves the workbook as a file; format 6 writes the active sheet as CSV.</summary>
         public void SaveAs(string Filename, object FileFormat = null)
