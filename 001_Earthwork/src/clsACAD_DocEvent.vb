@@ -35,6 +35,8 @@ Public Class clsACAD_DocEvent
 
         ' Skipped entirely while IsNewDocument is True, as set after a drawing is created.
         If IsAppRunning And Not IsNewDocument Then
+            ' Removed first, so a drawing that becomes current again keeps a single handler.
+            RemoveHandler e.Document.CommandWillStart, AddressOf Document_CommandWillStart
             AddHandler e.Document.CommandWillStart, AddressOf Document_CommandWillStart
 
             If SetActiveDocument() Then
@@ -56,6 +58,7 @@ Public Class clsACAD_DocEvent
     Public Sub DocumentManager_DocumentCreated(ByVal sender As Object, ByVal e As DocumentCollectionEventArgs)
 
         If IsAppRunning Then
+            RemoveHandler e.Document.CommandWillStart, AddressOf Document_CommandWillStart
             AddHandler e.Document.CommandWillStart, AddressOf Document_CommandWillStart
 
             If SetActiveDocument() Then

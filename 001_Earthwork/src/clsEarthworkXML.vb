@@ -794,7 +794,8 @@ Public Class clsEarthworkXML
             ProcessCrossSections = True
 
         Catch ex As Exception
-            myLog.WriteError(ex.Message, myClassName, myName)
+            ' myName now holds the name of the last helper called, so this routine is named here.
+            myLog.WriteError(ex.Message, myClassName, "ProcessCrossSections")
         Finally
             myLog.CallStackPop()
             ' The file is closed on every exit path, including early exits and exceptions. Rows
@@ -822,8 +823,9 @@ Public Class clsEarthworkXML
         Try
 
             dStation = dOffset + StartStation  'FutureProofing
-            ' Stations are rounded to three decimals before formatting.
-            strStation = Math.Round(dStation, 3).ToString
+            ' Stations are rounded to three decimals before formatting, and written with a period
+            ' whatever the current culture, as the "+" position is found from it.
+            strStation = Math.Round(dStation, 3).ToString(Globalization.CultureInfo.InvariantCulture)
 
             If AsMetricFormat Then  'We need to change formatting for Metric Stations
                 Select Case True

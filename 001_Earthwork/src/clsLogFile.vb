@@ -97,10 +97,9 @@ Public Class clsLogFile
             If Len(fileName) = 0 Then
                 Dim myDate As String
                 Dim arrDateParts() As String
-                ' Expects the short date as month/day/year separated by "/". A value like
-                ' "3/7/YYYY" becomes "YYYY-03-07", which sorts by date. Any other layout leaves
-                ' fewer parts, the indexing throws, and the open returns False.
-                arrDateParts = Split(Now.ToShortDateString, "/")
+                ' The date is written as month/day/year separated by "/" whatever the current
+                ' culture. A value like "3/7/YYYY" becomes "YYYY-03-07", which sorts by date.
+                arrDateParts = Split(Now.ToString("M/d/yyyy", Globalization.CultureInfo.InvariantCulture), "/")
 
                 If Len(arrDateParts(0)) = 1 Then
                     arrDateParts(0) = "0" & arrDateParts(0)
@@ -366,10 +365,13 @@ Public Class clsLogFile
     End Property
 
     ''' <summary>
-    ''' Only drops the stream references. It writes no footer.
+    ''' Closes the streams that are still open, so buffered lines reach the file, and drops the
+    ''' references. It writes no footer.
     ''' </summary>
     Protected Overridable Overloads Sub Dispose(ByVal disposing As Boolean)
         If Not Me.disposedValue Then
+            If tsIn IsNot Nothing Then tsIn.Close()
+            If tsOut IsNot Nothing Then tsOut.Close()
 
             tsIn = Nothing
             tsOut = Nothing

@@ -163,6 +163,7 @@ Public Class frmDivisions
             'after it is no longer valid
             'so simply stop processing
             If Not FormCollect() Then
+                myStatus.Hide()
                 Me.Show()
                 Exit Sub
             End If
@@ -316,6 +317,7 @@ Public Class frmDivisions
                     strMessage = "Cannot open Microsoft Excel spreadsheet file: " & xlFileName
                     MsgBox(strMessage, MsgBoxStyle.Exclamation, Me.Text)
                     myLog.WriteError(strMessage, Me.Text, myName)
+                    .AppStop()
                     Exit Function
                 End If
 

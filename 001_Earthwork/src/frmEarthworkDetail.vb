@@ -276,6 +276,7 @@ Public Class frmEarthworkDetail
             End If
             FormCollect = True
         Catch ex As Exception
+            MsgBox("Exception: " & ex.Message, MsgBoxStyle.Exclamation, Me.Text)
         End Try
     End Function
     Private Sub btnCancel_Click(ByVal sender As System.Object, _

@@ -220,6 +220,7 @@ Public Class frmEarthworkExpress
             Next
             FormCollect = True
         Catch ex As System.Exception
+            MsgBox("Exception: " & ex.Message, MsgBoxStyle.Exclamation, Me.Text)
         End Try
     End Function
 

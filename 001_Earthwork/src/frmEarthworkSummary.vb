@@ -189,6 +189,7 @@ Public Class frmEarthworkSummary
                             strMessage = "Cannot open Microsoft Excel spreadsheet file: " & xlFileName
                             MsgBox(strMessage, MsgBoxStyle.Exclamation, Me.Text)
                             myLog.WriteError(strMessage, Me.Text, myName)
+                            .AppStop()
                             myStatus.Hide()
                             Me.Show()
                             Exit Sub
@@ -234,8 +235,8 @@ Public Class frmEarthworkSummary
 
     ''' <summary>
     ''' Checks run in order and stop at the first failure with a message. Settings and factors are
-    ''' saved only after every numeric check passes and the division count is 6 or less. An
-    ''' exception returns False with no message.
+    ''' saved only after every numeric check passes and the division count is 1 to 6. An
+    ''' exception is shown and returns False.
     ''' </summary>
     Private Function FormCollect() As Boolean
         Dim bSuccess As Boolean
@@ -300,6 +301,10 @@ Public Class frmEarthworkSummary
                 MsgBox("Number of Divisions must less than " & 7.ToString, MsgBoxStyle.Exclamation, Me.Text)
                 Exit Function
             End If
+            If NumDivisions < 1 Then
+                MsgBox("Number of Divisions must be at least " & 1.ToString, MsgBoxStyle.Exclamation, Me.Text)
+                Exit Function
+            End If
 
             xlFileName = txtReportFileName.Text
             ' The workbook's folder is remembered so the next Browse opens there.
@@ -337,7 +342,7 @@ Public Class frmEarthworkSummary
             bSuccess = True
 
         Catch ex As System.Exception
-
+            MsgBox("Exception: " & ex.Message, MsgBoxStyle.Exclamation, Me.Text)
         End Try
 
 fcErrorHandler:

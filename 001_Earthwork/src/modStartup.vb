@@ -344,9 +344,10 @@ Module modStartup
             myStatus = Nothing
 
             ' Setting the references to Nothing alone leaves the objects until a later
-            ' collection. Forcing one here lets them be released when the macro ends.
-            System.GC.WaitForPendingFinalizers()
+            ' collection. Forcing one here, and waiting for the finalizers it queues, lets them be
+            ' released when the macro ends.
             System.GC.Collect()
+            System.GC.WaitForPendingFinalizers()
         End Try
 
     End Sub

@@ -28,12 +28,13 @@ Module modUtilities
                 sCommandLine = "mailto:" & sCommandLine
             End If
             If Subject <> "" Then
-                sCommandLine = sCommandLine & "?subject=" & Subject
+                sCommandLine = sCommandLine & "?subject=" & Uri.EscapeDataString(Subject)
             End If
             If Body <> "" Then
                 ' The body joins with "?" when there is no subject and "&" otherwise. For
-                ' example, subject "S" and body "B" give "mailto:...?subject=S&body=B".
-                sCommandLine = sCommandLine & IIf(Subject = "", "?", "&") & "body=" & Body
+                ' example, subject "S" and body "B" give "mailto:...?subject=S&body=B". Both are
+                ' escaped, so "&", "#", spaces and line breaks stay inside their field.
+                sCommandLine = sCommandLine & IIf(Subject = "", "?", "&") & "body=" & Uri.EscapeDataString(Body)
             End If
             Process.Start(sCommandLine)
 
