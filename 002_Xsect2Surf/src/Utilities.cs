@@ -26,23 +26,23 @@ namespace Xsect2Surf
         {
             List<string> retList = new List<string>();
             DocumentCollection doc = Application.DocumentManager;
-            using (Database db = doc.MdiActiveDocument.Database)
+            // The drawing's database and civil document stay open with the drawing: they are used,
+            // not disposed, here and below.
+            Database db = doc.MdiActiveDocument.Database;
+            Editor ed = doc.MdiActiveDocument.Editor;
+            CivilDocument civDoc = CivilApplication.ActiveDocument;
+            using (Transaction tr = db.TransactionManager.StartTransaction())
             {
-                Editor ed = doc.MdiActiveDocument.Editor;
-                using (CivilDocument civDoc = CivilApplication.ActiveDocument)
-                using (Transaction tr = db.TransactionManager.StartTransaction())
+                ObjectIdCollection alnids = civDoc.GetAlignmentIds();
+                foreach (ObjectId id in alnids)
                 {
-                    ObjectIdCollection alnids = civDoc.GetAlignmentIds();
-                    foreach (ObjectId id in alnids)
+                    DBObject dbObj = tr.GetObject(id, OpenMode.ForRead, false, false);
+                    if ((dbObj as Alignment) != null)
                     {
-                        DBObject dbObj = tr.GetObject(id, OpenMode.ForRead, false, false);
-                        if ((dbObj as Alignment) != null)
-                        {
-                            retList.Add((dbObj as Alignment).Name);
-                        }
+                        retList.Add((dbObj as Alignment).Name);
                     }
-                    tr.Commit();
                 }
+                tr.Commit();
             }
             return retList;
         }
@@ -51,8 +51,8 @@ namespace Xsect2Surf
         {
             List<string> retList = new List<string>();
             DocumentCollection doc = Application.DocumentManager;
-            using (Database db = doc.MdiActiveDocument.Database)
-            using (CivilDocument civDoc = CivilApplication.ActiveDocument)
+            Database db = doc.MdiActiveDocument.Database;
+            CivilDocument civDoc = CivilApplication.ActiveDocument;
             using (Transaction tr = db.TransactionManager.StartTransaction())
             {
                 using (LayerTable lt = (LayerTable)db.LayerTableId.GetObject(OpenMode.ForRead))
@@ -73,8 +73,8 @@ namespace Xsect2Surf
         {
             List<string> retList = new List<string>();
             DocumentCollection doc = Application.DocumentManager;
-            using (Database db = doc.MdiActiveDocument.Database)
-            using (CivilDocument civDoc = CivilApplication.ActiveDocument)
+            Database db = doc.MdiActiveDocument.Database;
+            CivilDocument civDoc = CivilApplication.ActiveDocument;
             using (Transaction tr = db.TransactionManager.StartTransaction())
             {
                 foreach(ObjectId styleId in civDoc.Styles.SurfaceStyles)
@@ -159,13 +159,20 @@ namespace Xsect2Surf
             Database db = doc.Database;
             Editor ed = doc.Editor;
             Extents3d ext=new Extents3d();
+            bool first = true;
 
             using (Transaction tr = db.TransactionManager.StartTransaction())
             {
                 foreach (ObjectId objId in objIdc)
                 {
                     Entity ent = (Entity)tr.GetObject(objId, OpenMode.ForRead);
-                    ext.AddExtents(ent.GeometricExtents);
+                    // A new Extents3d is the box at the origin, so it starts from the first
+                    // entity's extents rather than growing from the origin.
+                    if (first)
+                        ext = ent.GeometricExtents;
+                    else
+                        ext.AddExtents(ent.GeometricExtents);
+                    first = false;
                 }
                 tr.Commit();
             }
@@ -300,7 +307,7 @@ namespace Xsect2Surf
             if (idc == null || idc.Count < 1)
                 return null;
             DocumentCollection docs = Application.DocumentManager;
-            using (Database db = docs.MdiActiveDocument.Database)
+            Database db = docs.MdiActiveDocument.Database;
             using (Transaction tr = db.TransactionManager.StartTransaction())
             {
                 foreach(ObjectId objId in idc)
@@ -359,8 +366,8 @@ namespace Xsect2Surf
             List<Point2dCollection> target = null;
             List <Point3dCollection> lst = new List<Point3dCollection>();
             DocumentCollection docs = Application.DocumentManager;
-            using (Database db = docs.MdiActiveDocument.Database)
-            using (CivilDocument doc = CivilApplication.ActiveDocument)
+            Database db = docs.MdiActiveDocument.Database;
+            CivilDocument doc = CivilApplication.ActiveDocument;
             using (Transaction tr = db.TransactionManager.StartTransaction())
             {
                 Alignment horiz = tr.GetObject(alignment, OpenMode.ForRead, false, false) as Alignment;
@@ -425,8 +432,8 @@ namespace Xsect2Surf
         {
             Dictionary<string, Point3d> dict = new Dictionary<string, Point3d>();
             DocumentCollection docs = Application.DocumentManager;
-            using (Database db = docs.MdiActiveDocument.Database)
-            using (CivilDocument doc = CivilApplication.ActiveDocument)
+            Database db = docs.MdiActiveDocument.Database;
+            CivilDocument doc = CivilApplication.ActiveDocument;
             using (Transaction tr = db.TransactionManager.StartTransaction())
             {
                 Alignment horiz = tr.GetObject(alignment, OpenMode.ForRead, false, false) as Alignment;
@@ -543,7 +550,7 @@ namespace Xsect2Surf
             if (isHughesFormat)
             {
                 StringBuilder sb = new StringBuilder();
-                sb.AppendFormat("{0}{1}{2}", station / stationIncrement, delimiter, station % stationIncrement);
+                sb.AppendFormat("{0}{1}{2}", Math.Floor(station / stationIncrement), delimiter, Math.Floor(station % stationIncrement));
                 if (decimalSeparatorPosition > 0)
                 {
                     strStation = strStation.Substring(decimalSeparatorPosition);

@@ -207,6 +207,9 @@ namespace Xsect2Surf
                 System.Runtime.Serialization.Formatters.Binary.BinaryFormatter bFormatter = new System.Runtime.Serialization.Formatters.Binary.BinaryFormatter();
                 bFormatter.Binder = new DomainBinder();
 
+                // The record is read inside a transaction of its own, which keeps it open after the
+                // lookup's transaction has ended.
+                using (Transaction trans = db.TransactionManager.StartTransaction())
                 using (Xrecord xrecord = FindXRecordInExtensionDictionary(xsectDictId, kXSECTkey, db))
                 {
 
@@ -247,6 +250,7 @@ namespace Xsect2Surf
 
                         }
                     }
+                    trans.Commit();
       
       
             

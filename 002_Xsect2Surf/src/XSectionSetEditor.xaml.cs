@@ -59,7 +59,8 @@ namespace Xsect2Surf
                 xSectSets = myXrecordaccess.getObjectfromXRecord(xsectDictId, autoCadDb);
                 if (xSectSets == null)
                 {
-                    this.DialogResult = false;
+                    // A dialog result can only be set once the window is shown, so it closes then.
+                    Loaded += (sender, e) => this.DialogResult = false;
                     return;
                 }
             }
@@ -127,6 +128,10 @@ namespace Xsect2Surf
                 {
                     cboStyle.SelectedItem = oSectSet.style;
                 }
+                else
+                {
+                    cboStyle.SelectedIndex = -1;
+                }
             }
             else
             {
@@ -138,6 +143,10 @@ namespace Xsect2Surf
                 if (horzList.Contains(oSectSet.alignment))
                 {
                     cboHorz.SelectedItem = oSectSet.alignment;
+                }
+                else
+                {
+                    cboHorz.SelectedIndex = -1;
                 }
             }
             else
@@ -507,7 +516,8 @@ namespace Xsect2Surf
                 textvert.Text = "";
             }
 
-            if (oSectSet.xsections[listBox1.SelectedIndex].elev > 0)
+            // The reference elevation goes with the elevation point and may be zero or below.
+            if (oSectSet.xsections[listBox1.SelectedIndex].elevPt != null)
             {
                 textElev.Text = oSectSet.xsections[listBox1.SelectedIndex].elev.ToString();
             }
@@ -688,7 +698,11 @@ namespace Xsect2Surf
                 if (!tempId.IsValid)
                 {
                     MessageBox.Show("Invalid Polyline", "Warning", MessageBoxButton.OK, MessageBoxImage.Warning);
+                    // The box is set back without running its other handler, which would find
+                    // the same polyline and set it back again.
+                    checkBox1.Unchecked -= checkBox1_Unchecked;
                     checkBox1.IsChecked = !checkBox1.IsChecked;
+                    checkBox1.Unchecked += checkBox1_Unchecked;
                     return;
                 }
                 poly1.Add(tempId);
@@ -711,7 +725,11 @@ namespace Xsect2Surf
                 if (!tempId.IsValid)
                 {
                     MessageBox.Show("Invalid Polyline", "Warning", MessageBoxButton.OK, MessageBoxImage.Warning);
+                    // The box is set back without running its other handler, which would find
+                    // the same polyline and set it back again.
+                    checkBox1.Checked -= checkBox1_Checked;
                     checkBox1.IsChecked = !checkBox1.IsChecked;
+                    checkBox1.Checked += checkBox1_Checked;
                     return;
                 }
                 poly1.Add(tempId);
@@ -963,6 +981,7 @@ namespace Xsect2Surf
                             {
                                 starter.JoinEntities(teng.ToArray());
                             }
+                            teng.ForEach(t => t.Dispose());
 
                             Polyline3d ender = new Polyline3d(Poly3dType.SimplePoly, endSect[0], false);
                             teng = new List<Polyline3d>();
@@ -974,11 +993,15 @@ namespace Xsect2Surf
                             {
                                 ender.JoinEntities(teng.ToArray());
                             }
+                            teng.ForEach(t => t.Dispose());
 
                             boundary.JoinEntity(starter);
                             boundary.JoinEntity(ender);
 
                             boundary.JoinEntity(boundary1);
+                            // The joined pieces never go into the drawing, so they are freed here.
+                            starter.Dispose();
+                            ender.Dispose();
 
                             boundary.Closed = true;
 
@@ -998,6 +1021,14 @@ namespace Xsect2Surf
                             bouId = autoCadMs.AppendEntity(boundary);
                             tr.AddNewlyCreatedDBObject(boundary, true);
                         }
+                        else
+                        {
+                            // Without the first and last sections the boundary cannot be closed, so
+                            // the surface is made without one.
+                            boundary.Dispose();
+                            boundary = null;
+                        }
+                        boundary1.Dispose();
                     }
                     catch (Exception)
                     {
@@ -1226,6 +1257,8 @@ namespace Xsect2Surf
                 return;
             }
 
+            // A point taken from the list is copied, so the listed point keeps its name and label.
+            feaPt = new pointSerial(feaPt.X, feaPt.Y);
             feaPt.name = textFeaName.Text;
 
             oSectSet.xsections[comboBox1.SelectedIndex].featurePoints.Add(feaPt);
@@ -1573,6 +1606,8 @@ namespace Xsect2Surf
             }
             else
             {
+                // A cancelled prompt brings the hidden window back, with the set as it was.
+                this.ShowDialog();
                 return;
             }
 
@@ -1593,6 +1628,7 @@ namespace Xsect2Surf
             }
             else
             {
+                this.ShowDialog();
                 return;
             }
 
@@ -1613,6 +1649,7 @@ namespace Xsect2Surf
             }
             else
             {
+                this.ShowDialog();
                 return;
             }
 

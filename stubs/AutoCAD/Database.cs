@@ -71,9 +71,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal readonly List<Transaction> Active = new List<Transaction>();
 
         /// <summary>Starts a transaction, which stays open until it is committed, aborted or
-        /// disposed.</summary>
+        /// disposed; a disposed database starts none.</summary>
         public Transaction StartTransaction()
         {
+            if (db.IsDisposed) throw new ObjectDisposedException("Database");
             var tr = new Transaction(db);
             Active.Add(tr);
             return tr;
@@ -187,7 +188,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
         private static double Num(XElement e, string name) =>
             double.Parse((string)e.Attribute(name), CultureInfo.InvariantCulture);
 
-        // Disposing a document's database is a no-op: the drawing stays open in the host.
-        public void Dispose() { }
+        /// <summary>Disposing a document's database frees the drawing under the open document:
+        /// it takes no transaction after that.</summary>
+        public bool IsDisposed { get; private set; }
+        public void Dispose() { IsDisposed = true; }
     }
 }

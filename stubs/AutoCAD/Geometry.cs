@@ -45,16 +45,16 @@ namespace Autodesk.AutoCAD.Geometry
         public Matrix3d Inverse() => this;
     }
 
+    /// <summary>A box; a new one with no points is the empty box at the origin, which
+    /// AddExtents grows to take the other in.</summary>
     public struct Extents3d
     {
-        private bool set;
-        public Extents3d(Point3d min, Point3d max) { MinPoint = min; MaxPoint = max; set = true; }
+        public Extents3d(Point3d min, Point3d max) { MinPoint = min; MaxPoint = max; }
         public Point3d MinPoint { get; private set; }
         public Point3d MaxPoint { get; private set; }
 
         public void AddExtents(Extents3d other)
         {
-            if (!set) { this = other; return; }
             MinPoint = new Point3d(Math.Min(MinPoint.X, other.MinPoint.X), Math.Min(MinPoint.Y, other.MinPoint.Y), Math.Min(MinPoint.Z, other.MinPoint.Z));
             MaxPoint = new Point3d(Math.Max(MaxPoint.X, other.MaxPoint.X), Math.Max(MaxPoint.Y, other.MaxPoint.Y), Math.Max(MaxPoint.Z, other.MaxPoint.Z));
         }
