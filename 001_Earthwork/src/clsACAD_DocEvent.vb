@@ -44,9 +44,11 @@ Public Class clsACAD_DocEvent
                 ' not refresh the form again.
                 IsNewDocument = Not oldDocName = acadDoc.Name
 
+                ' Only the detail dialog reads the drawing; the express and summary dialogs leave
+                ' myForm empty.
                 If IsNewDocument Then
                     oldDocName = acadDoc.Name
-                    myForm.UpdateFromActiveFile()
+                    If myForm IsNot Nothing Then myForm.UpdateFromActiveFile()
                 End If
 
             End If
@@ -66,7 +68,7 @@ Public Class clsACAD_DocEvent
                 ' shown.
                 oldDocName = acadDoc.Name
                 IsNewDocument = True
-                myForm.UpdateFromActiveFile()
+                If myForm IsNot Nothing Then myForm.UpdateFromActiveFile()
             End If
         End If
 

@@ -3,7 +3,8 @@ Imports Acad = Autodesk.AutoCAD.ApplicationServices.Application
 
 ''' <summary>
 ''' EarthworkDetail (E2) in custom and express mode, the station conversions across the sample
-''' alignment's equation (raw 5+00 is station 10+00 of section 2), and the drawing events (E4).
+''' alignment's equation (raw 5+00 is station 10+00 of section 2), and the drawing events (E4),
+''' which refresh the detail dialog and leave the other dialogs alone.
 ''' </summary>
 Public Class DetailTests
 
@@ -108,6 +109,20 @@ Public Class DetailTests
             If second IsNot Nothing Then Acad.DocumentManager.Close(second)
             Acad.DocumentManager.MdiActiveDocument = first
             IsClosing = False
+            Cancel(dlg)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ANewDrawingLeavesTheExpressDialogAlone()
+        myForm = Nothing    ' as in a session that has shown no detail dialog
+        Dim dlg = Drawing.RunCommand("EarthworkExpress")
+        Dim first = Acad.DocumentManager.MdiActiveDocument
+        Try
+            Acad.DocumentManager.Close(Acad.DocumentManager.Open(DataFile("Second.dwg.xml")))
+            Assert.True(dlg.Visible)
+        Finally
+            Acad.DocumentManager.MdiActiveDocument = first
             Cancel(dlg)
         End Try
     End Sub
