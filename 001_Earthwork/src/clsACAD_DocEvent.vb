@@ -33,8 +33,8 @@ Public Class clsACAD_DocEvent
 
     Public Sub DocumentManager_DocumentBecameCurrent(ByVal sender As Object, ByVal e As DocumentCollectionEventArgs)
 
-        ' Skipped entirely while IsNewDocument is True, as set after a drawing is created.
-        If IsAppRunning And Not IsNewDocument Then
+        ' A drawing that was just created is already shown: its name matches oldDocName below.
+        If IsAppRunning Then
             ' Removed first, so a drawing that becomes current again keeps a single handler.
             RemoveHandler e.Document.CommandWillStart, AddressOf Document_CommandWillStart
             AddHandler e.Document.CommandWillStart, AddressOf Document_CommandWillStart

@@ -103,6 +103,8 @@ Public Class DetailTests
             second = Acad.DocumentManager.Open(DataFile("Second.dwg.xml"))
             Assert.Equal("02+00", Find(Of TextBox)(dlg, "txtStarting").Text)
             Assert.Equal("10+00", Find(Of TextBox)(dlg, "txtEnding").Text)
+            Acad.DocumentManager.MdiActiveDocument = first
+            Assert.Equal("16+00(2)", Find(Of TextBox)(dlg, "txtEnding").Text)
             second.SendCommand("QUIT")
             Assert.True(IsClosing)
         Finally
