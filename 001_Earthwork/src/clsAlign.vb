@@ -583,6 +583,8 @@ Friend Class clsAlign
         '--- Use Raw station to find CAiCE station along with the section ID
         Dim rStation As Double
         Dim eq1, remainder As Double
+        ' Stations count down from the ahead station of a decreasing equation.
+        Dim direction As Double = 1
         GetStationString = ""
 
         If inAlg Is Nothing Then Exit Function
@@ -613,12 +615,13 @@ Friend Class clsAlign
                     End If
                     rStation = iEq.RawStationBack
                     eq1 = iEq.StationAhead
+                    direction = If(iEq.Type = Land.AeccStationEquationType.aeccDecreasing, -1, 1)
                     SectionID = SectionID + 1
                 Next
 
                 remainder = RawStation - rStation
 
-                rStation = eq1 + remainder
+                rStation = eq1 + direction * remainder
 
                 GetStationString = OffsetToStationFormat(rStation, 0, AsCAiCEFormat, SectionID)
             End If
@@ -633,6 +636,8 @@ Friend Class clsAlign
     Public Function GetStationString(ByVal inAlg As Autodesk.AECC.Interop.Land.AeccAlignment, ByVal RawStation As Double, ByRef SectionID As Integer, Optional ByVal AsCAiCEFormat As Boolean = True) As String
         '--- Use Raw station to find CAiCE station along with the section ID
         Dim rStation As Double, eq1 As Double, remainder As Double
+        ' Stations count down from the ahead station of a decreasing equation.
+        Dim direction As Double = 1
 
         If SectionID <= 0 Then SectionID = 0
         GetStationString = ""
@@ -666,6 +671,7 @@ Friend Class clsAlign
                         End If
                         rStation = iEq.RawStationBack
                         eq1 = iEq.StationAhead
+                        direction = If(iEq.Type = Land.AeccStationEquationType.aeccDecreasing, -1, 1)
                         i = i + 1
                     Next
                     ' Past the last equation the station lies in the last section, Count + 1.
@@ -681,10 +687,11 @@ Friend Class clsAlign
                     iEq = inAlg.StationEquations.Item(SectionID - 2)
                     eq1 = iEq.StationAhead
                     rStation = iEq.RawStationBack
+                    direction = If(iEq.Type = Land.AeccStationEquationType.aeccDecreasing, -1, 1)
             End Select
 
             remainder = RawStation - rStation
-            rStation = eq1 + remainder
+            rStation = eq1 + direction * remainder
 
             GetStationString = OffsetToStationFormat(rStation, 0, AsCAiCEFormat, SectionID)
 

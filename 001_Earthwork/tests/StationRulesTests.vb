@@ -34,6 +34,7 @@ Public Class StationRulesTests
         Try
             Dim ramp = Alignment("Ramp D")
             Assert.Equal({550.0}, cAlign.GetRawStation(ramp, "08+50"))
+            Assert.Equal("08+50(2)", cAlign.GetStationString(ramp, 550, True))
             ' Rounding in a section that counts down goes to the multiple below.
             Dim rounded As String = ""
             Dim newSection As Integer
