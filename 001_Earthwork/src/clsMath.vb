@@ -814,7 +814,9 @@ Public Class clsMath
         Dim Min As Integer
         Dim Max As Integer
 
-        NormVector = VectorCrossProduct3D(points(0), points(0 + 1))
+        ' The normal is the cross product of the first two edges, so it holds wherever the
+        ' polygon's plane lies.
+        NormVector = VectorCrossProduct3D(VectorSubract3D(points(0), points(0 + 1)), VectorSubract3D(points(0 + 1), points(0 + 2)))
         ProjectionA = Math.Abs(NormVector.X)
         ProjectionB = Math.Abs(NormVector.Y)
         ProjectionC = Math.Abs(NormVector.Z)

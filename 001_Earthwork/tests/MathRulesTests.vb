@@ -27,7 +27,7 @@ Public Class MathRulesTests
                         New clsMath.pt2D With {.X = 1, .Y = 2}}
         Assert.Equal(1.0, cMath.AreaPolygon2D(square2D))
         Assert.Equal(1.0, cMath.AreaPolygon2D({P3(1, 2, 0), P3(1, 1, 0), P3(0, 1, 0), P3(0, 2, 0), P3(1, 2, 0)}))
-        Assert.Equal(1.0, cMath.AreaPolygon3D({P3(1, 1, 0), P3(1, 2, 0), P3(2, 2, 0), P3(2, 1, 0), P3(1, 1, 0)}))
+        Assert.Equal(1.0, cMath.AreaPolygon3D({P3(1, 1, 5), P3(1, 2, 5), P3(2, 2, 5), P3(2, 1, 5), P3(1, 1, 5)}))
         Dim normal = cMath.VectorCrossProduct3D(P3(1, 0, 0), P3(0, 1, 0))
         Assert.Equal((0.0, 0.0, 1.0), (normal.X, normal.Y, normal.Z))
     End Sub
