@@ -74,11 +74,8 @@ Public Class DetailTests
 
     <Fact>
     Public Sub StationsConvertBothWaysAcrossTheEquation()
-        Drawing.Load()
-        Dim comApp As Autodesk.AutoCAD.Interop.IAcadApplication = Acad.AcadApplication
-        Dim civil As Autodesk.AECC.Interop.UiLand.IAeccApplication = comApp.GetInterfaceObject("AeccXUiLand.AeccApplication.9.0")
         Dim cAlign As New clsAlign
-        Dim alg = cAlign.GetAlignmentByName("CENTERLINE", civil.ActiveDocument)
+        Dim alg = cAlign.GetAlignmentByName("CENTERLINE", CivilDocument())
         Assert.NotNull(alg)
         Assert.Equal("04+99.5(1)", cAlign.GetStationString(alg, 499.5, True))
         Assert.Equal("10+00(2)", cAlign.GetStationString(alg, 500, True))
@@ -87,9 +84,9 @@ Public Class DetailTests
         Assert.Equal(450.0, cAlign.GetRawStation(alg, "04+50(1)", , True))
         Assert.Equal(1050.0, cAlign.GetRawStation(alg, "10+50", , True))                ' no section: taken as raw
         Assert.Equal(0.0, cAlign.GetRawStation(alg, "1x+50(2)", , True))
-        Dim site = cAlign.GetAlignmentByName("Ramp A", civil.ActiveDocument)
+        Dim site = cAlign.GetAlignmentByName("Ramp A", CivilDocument())
         Assert.Equal("01+00", cAlign.GetStationString(site, 0, True))          ' an alignment in a site, without equations
-        Assert.Null(cAlign.GetAlignmentByName("Nowhere", civil.ActiveDocument))
+        Assert.Null(cAlign.GetAlignmentByName("Nowhere", CivilDocument()))
     End Sub
 
     <Fact>

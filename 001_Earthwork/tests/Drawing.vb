@@ -37,6 +37,14 @@ Public Module Drawing
         loaded = True
     End Sub
 
+    ''' <summary>The Civil 3D COM document of the active drawing, as the plug-in reaches it.</summary>
+    Public Function CivilDocument() As Autodesk.AECC.Interop.UiLand.IAeccDocument
+        Load()
+        Dim comApp As Autodesk.AutoCAD.Interop.IAcadApplication = Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication
+        Dim civil As Autodesk.AECC.Interop.UiLand.IAeccApplication = comApp.GetInterfaceObject("AeccXUiLand.AeccApplication.9.0")
+        Return civil.ActiveDocument
+    End Function
+
     ''' <summary>Runs a command and gives back the dialog that it opened.</summary>
     Public Function RunCommand(command As String) As Form
         Load()

@@ -10,10 +10,7 @@ Public Class StationRulesTests
     Private ReadOnly cAlign As New clsAlign
 
     Private Function Alignment(name As String) As Autodesk.AECC.Interop.Land.AeccAlignment
-        Drawing.Load()
-        Dim comApp As Autodesk.AutoCAD.Interop.IAcadApplication = Acad.AcadApplication
-        Dim civil As Autodesk.AECC.Interop.UiLand.IAeccApplication = comApp.GetInterfaceObject("AeccXUiLand.AeccApplication.9.0")
-        Return cAlign.GetAlignmentByName(name, civil.ActiveDocument)
+        Return cAlign.GetAlignmentByName(name, CivilDocument())
     End Function
 
     <Fact>
