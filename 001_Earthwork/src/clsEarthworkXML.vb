@@ -569,7 +569,7 @@ Public Class clsEarthworkXML
 
             ' Formulas refer to rows by number, so this must match the first data row of the
             ' sheet. Factor cells are read from row 4.
-            listRowIndex = 6 'this is the row in the spreadsheet - The first row has data
+            listRowIndex = DATA_ROW_START_DETAIL 'this is the row in the spreadsheet - The first row has data
             previousRowIndex = 0
             isFirstRow = True
 
@@ -679,38 +679,38 @@ Public Class clsEarthworkXML
                                 '                   expansionFactorRock))*expansionFactorFill)-reducedMarshExcInFill-reducedEBSinFill)+massOrdinatePrevious
 
                                 xSectionColumns(15) = "=" & colDetail.cVolCut & startFill & "*" & _
-                                            colDetail.cExpandedCut & 4.ToString & "+" & colDetail.cExpandedCut & stopFill
+                                            colDetail.cExpandedCut & EXPANSION_FACTOR_ROW_DETAIL.ToString & "+" & colDetail.cExpandedCut & stopFill
 
                                 ' Each expanded and reduced column adds the current row's term to
                                 ' the same column on the previous row, so the values accumulate
                                 ' down the sheet. Row 4 of each factor column supplies the factor,
                                 ' and the first row's zeros start the running totals.
                                 currFill = colDetail.cVolFill & startFill & "-(" & colDetail.cVolRockExc & startFill & "*" & _
-                                            colDetail.cExpandedRock & 4.ToString & "))*" & colDetail.cExpandedFill & 4.ToString
+                                            colDetail.cExpandedRock & EXPANSION_FACTOR_ROW_DETAIL.ToString & "))*" & colDetail.cExpandedFill & EXPANSION_FACTOR_ROW_DETAIL.ToString
                                 ' This "=(" supplies the opening bracket that pairs with the
                                 ' unmatched ")" inside currFill. The two strings only balance when
                                 ' joined here.
                                 xSectionColumns(16) = "=(" & currFill & "+" & colDetail.cExpandedFill & stopFill
 
                                 startBackfillEBSMarsh = colDetail.cVolMarshExc & startFill & "*" & _
-                                            colDetail.cExpandedMarshBackFill & 4.ToString
+                                            colDetail.cExpandedMarshBackFill & EXPANSION_FACTOR_ROW_DETAIL.ToString
                                 xSectionColumns(17) = "=" & startBackfillEBSMarsh & "+" & colDetail.cExpandedMarshBackFill & stopFill
 
                                 xSectionColumns(18) = "=" & colDetail.cVolRockExc & startFill & "*" & _
-                                            colDetail.cExpandedRock & 4.ToString & "+" & colDetail.cExpandedRock & stopFill
+                                            colDetail.cExpandedRock & EXPANSION_FACTOR_ROW_DETAIL.ToString & "+" & colDetail.cExpandedRock & stopFill
 
                                 startBackfillEBS = colDetail.cVolEBS & startFill & "*" & _
-                                            colDetail.cExpandedEBSBackfill & 4.ToString
+                                            colDetail.cExpandedEBSBackfill & EXPANSION_FACTOR_ROW_DETAIL.ToString
                                 xSectionColumns(19) = "=" & startBackfillEBS & "+" & colDetail.cExpandedEBSBackfill & stopFill
 
                                 ' startEBS holds the reduced marsh term and stopEBS the reduced
                                 ' EBS term. Both are reused in the mass ordinate below.
                                 startEBS = colDetail.cVolMarshExc & startFill & "*" & _
-                                            colDetail.cReducedMarshInFill & 4.ToString
+                                            colDetail.cReducedMarshInFill & EXPANSION_FACTOR_ROW_DETAIL.ToString
                                 xSectionColumns(20) = "=" & startEBS & "+" & colDetail.cReducedMarshInFill & stopFill
 
                                 stopEBS = colDetail.cVolEBS & startFill & "*" & _
-                                            colDetail.cReducedEBSInFill & 4.ToString
+                                            colDetail.cReducedEBSInFill & EXPANSION_FACTOR_ROW_DETAIL.ToString
                                 xSectionColumns(21) = "=" & stopEBS & "+" & colDetail.cReducedEBSInFill & stopFill
 
 
@@ -719,8 +719,8 @@ Public Class clsEarthworkXML
                                                         colDetail.cVolSalvaged & startFill & "-((" & _
                                                         colDetail.cVolFill & startFill & "-(" & _
                                                         colDetail.cVolRockExc & startFill & "*" & _
-                                                        colDetail.cExpandedRock & 4.ToString & "))*" & _
-                                                        colDetail.cExpandedFill & 4.ToString & ")"
+                                                        colDetail.cExpandedRock & EXPANSION_FACTOR_ROW_DETAIL.ToString & "))*" & _
+                                                        colDetail.cExpandedFill & EXPANSION_FACTOR_ROW_DETAIL.ToString & ")"
 
                                 ' Each option subtracts the same current-row term used in the
                                 ' corresponding expanded or reduced column. The options are
@@ -763,7 +763,7 @@ Public Class clsEarthworkXML
             Next
 
             ' Start Calculation Totals
-            If listRowIndex > 6 Then 'add 2 empty rowse
+            If listRowIndex > DATA_ROW_START_DETAIL Then 'add 2 empty rowse
                 ReDim xSectionColumns(0)
                 ' ReDim without Preserve clears every entry, so the rows below come out blank.
                 ReDim xSectionColumns(22)
@@ -780,12 +780,12 @@ Public Class clsEarthworkXML
                 'rockExcTot Formula=Sum ("and letter volumeRockExc" & rowStart - stopRow)
                 'ebsTot Formula=Sum ("and letter volumeEbs" & rowStart - stopRow)
 
-                xSectionColumns(9) = "=SUM(" & colDetail.cVolCut & 6.ToString & ":" & colDetail.cVolCut & previousRowIndex.ToString & ")"
-                xSectionColumns(10) = "=SUM(" & colDetail.cVolSalvaged & 6.ToString & ":" & colDetail.cVolSalvaged & previousRowIndex.ToString & ")"
-                xSectionColumns(11) = "=SUM(" & colDetail.cVolFill & 6.ToString & ":" & colDetail.cVolFill & previousRowIndex.ToString & ")"
-                xSectionColumns(12) = "=SUM(" & colDetail.cVolMarshExc & 6.ToString & ":" & colDetail.cVolMarshExc & previousRowIndex.ToString & ")"
-                xSectionColumns(13) = "=SUM(" & colDetail.cVolRockExc & 6.ToString & ":" & colDetail.cVolRockExc & previousRowIndex.ToString & ")"
-                xSectionColumns(14) = "=SUM(" & colDetail.cVolEBS & 6.ToString & ":" & colDetail.cVolEBS & previousRowIndex.ToString & ")"
+                xSectionColumns(9) = "=SUM(" & colDetail.cVolCut & DATA_ROW_START_DETAIL.ToString & ":" & colDetail.cVolCut & previousRowIndex.ToString & ")"
+                xSectionColumns(10) = "=SUM(" & colDetail.cVolSalvaged & DATA_ROW_START_DETAIL.ToString & ":" & colDetail.cVolSalvaged & previousRowIndex.ToString & ")"
+                xSectionColumns(11) = "=SUM(" & colDetail.cVolFill & DATA_ROW_START_DETAIL.ToString & ":" & colDetail.cVolFill & previousRowIndex.ToString & ")"
+                xSectionColumns(12) = "=SUM(" & colDetail.cVolMarshExc & DATA_ROW_START_DETAIL.ToString & ":" & colDetail.cVolMarshExc & previousRowIndex.ToString & ")"
+                xSectionColumns(13) = "=SUM(" & colDetail.cVolRockExc & DATA_ROW_START_DETAIL.ToString & ":" & colDetail.cVolRockExc & previousRowIndex.ToString & ")"
+                xSectionColumns(14) = "=SUM(" & colDetail.cVolEBS & DATA_ROW_START_DETAIL.ToString & ":" & colDetail.cVolEBS & previousRowIndex.ToString & ")"
 
                 myOutput.CSV_WriteTableRow(xSectionColumns, False)
             End If

@@ -52,9 +52,9 @@ Public Class frmDivisions
             ' The output sheet and the two templates are left out so they can never be picked as
             ' detail sheets. EarthworkSummary is the same name set as the summary sheet in
             ' FormCollect.
-            If mySheetArray(intSheet) <> "EarthworkSummary" _
-                And mySheetArray(intSheet) <> "Template-Summary" _
-                And mySheetArray(intSheet) <> "Template-Detail" Then
+            If mySheetArray(intSheet) <> SHEET_SUMMARY _
+                And mySheetArray(intSheet) <> TEMPLATE_SUMMARY _
+                And mySheetArray(intSheet) <> TEMPLATE_DETAIL Then
                 ' All six lists get the same items in the same order.
                 listWorksheets1.Items.Add(mySheetArray(intSheet))
                 listWorksheets2.Items.Add(mySheetArray(intSheet))
@@ -76,8 +76,8 @@ Public Class frmDivisions
         ' above 6 are clamped to 6.
         If iDivisions <= 0 Then Exit Sub
 
-        If iDivisions > 6 Then
-            NumDivisions = 6
+        If iDivisions > DIVISIONS_MAX Then
+            NumDivisions = DIVISIONS_MAX
         Else
             NumDivisions = iDivisions
         End If
@@ -223,7 +223,7 @@ Public Class frmDivisions
             UBoundDivision = NumDivisions - 1
 
             myEwkDivisions.Count = NumDivisions
-            myEwkDivisions.xlSheetName = "EarthworkSummary"
+            myEwkDivisions.xlSheetName = SHEET_SUMMARY
             ReDim myEwkDivisions.Division(UBoundDivision)
 
             'get all of the sheets first
@@ -457,7 +457,7 @@ Public Class frmDivisions
                     .AllStations = True
 
                     '   Find first row with data
-                    .StartingRow = 6
+                    .StartingRow = DATA_ROW_START_DETAIL
 
                     'set worksheet
                     If Not appXL.SetWorksheet(sheetArray(idDetail)) Then

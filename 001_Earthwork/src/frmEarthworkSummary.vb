@@ -297,8 +297,8 @@ Public Class frmEarthworkSummary
             NumDivisions = CInt(txtDivisions.Text)
             ' CInt rounds before this check. For example, 6.4 and 6.5 become 6 and pass, while 6.6
             ' becomes 7 and is rejected.
-            If NumDivisions > 6 Then
-                MsgBox("Number of Divisions must less than " & 7.ToString, MsgBoxStyle.Exclamation, Me.Text)
+            If NumDivisions > DIVISIONS_MAX Then
+                MsgBox("Number of Divisions must less than " & (DIVISIONS_MAX + 1).ToString, MsgBoxStyle.Exclamation, Me.Text)
                 Exit Function
             End If
             If NumDivisions < 1 Then

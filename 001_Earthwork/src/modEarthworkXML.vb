@@ -258,21 +258,21 @@ Module modEarthworkXML
                     Exit Function
                 End If
                 If .WorksheetExists(xlSheetName) = False Then
-                    .WorksheetInsert(xlSheetName, "Template-Detail")
+                    .WorksheetInsert(xlSheetName, TEMPLATE_DETAIL)
                 End If
-                .WorksheetCopy("Template-Detail", xlSheetName)
+                .WorksheetCopy(TEMPLATE_DETAIL, xlSheetName)
                 ' Only this call names the detail sheet; the calls after it pass just a cell
                 ' address. The detail factors go in row 4.
-                .UpdateCell(xlSheetName, colDetail.cExpandedCut & 4.ToString, efDetail.efCut.ToString)
-                .UpdateCell(colDetail.cExpandedFill & 4.ToString, efDetail.efExpandedFill.ToString)
-                .UpdateCell(colDetail.cExpandedMarshBackFill & 4.ToString, efDetail.efExpandedMarshBackfill.ToString)
-                .UpdateCell(colDetail.cExpandedRock & 4.ToString, efDetail.efExpandedRock.ToString)
-                .UpdateCell(colDetail.cExpandedEBSBackfill & 4.ToString, efDetail.efExpandedEBSBackfill.ToString)
-                .UpdateCell(colDetail.cReducedMarshInFill & 4.ToString, efDetail.efReducedMarshInFill.ToString)
-                .UpdateCell(colDetail.cReducedEBSInFill & 4.ToString, efDetail.efReducedEBSInFill.ToString)
+                .UpdateCell(xlSheetName, colDetail.cExpandedCut & EXPANSION_FACTOR_ROW_DETAIL.ToString, efDetail.efCut.ToString)
+                .UpdateCell(colDetail.cExpandedFill & EXPANSION_FACTOR_ROW_DETAIL.ToString, efDetail.efExpandedFill.ToString)
+                .UpdateCell(colDetail.cExpandedMarshBackFill & EXPANSION_FACTOR_ROW_DETAIL.ToString, efDetail.efExpandedMarshBackfill.ToString)
+                .UpdateCell(colDetail.cExpandedRock & EXPANSION_FACTOR_ROW_DETAIL.ToString, efDetail.efExpandedRock.ToString)
+                .UpdateCell(colDetail.cExpandedEBSBackfill & EXPANSION_FACTOR_ROW_DETAIL.ToString, efDetail.efExpandedEBSBackfill.ToString)
+                .UpdateCell(colDetail.cReducedMarshInFill & EXPANSION_FACTOR_ROW_DETAIL.ToString, efDetail.efReducedMarshInFill.ToString)
+                .UpdateCell(colDetail.cReducedEBSInFill & EXPANSION_FACTOR_ROW_DETAIL.ToString, efDetail.efReducedEBSInFill.ToString)
                 ' Data is imported from row 6, the row GetEarthworkDivisions_Express takes as the
                 ' first detail row of every detail sheet.
-                .ImportCSV(strRptFile, xlSheetName, 6, True)
+                .ImportCSV(strRptFile, xlSheetName, DATA_ROW_START_DETAIL, True)
                 .CloseFile()
                 .AppStop()
             End With
@@ -343,9 +343,9 @@ Module modEarthworkXML
                 ' Names are compared in lower case, so the two templates and the summary sheet are
                 ' skipped whatever their case. Every other sheet counts as a detail sheet.
                 Select Case LCase(arrWorksheets(x))
-                    Case LCase("Template-Detail")
-                    Case LCase("Template-Summary")
-                    Case LCase("EarthworkSummary")
+                    Case LCase(TEMPLATE_DETAIL)
+                    Case LCase(TEMPLATE_SUMMARY)
+                    Case LCase(SHEET_SUMMARY)
                     Case Else
                         worksheetCount += 1
                         arrEarthworkWorksheets(worksheetCount) = arrWorksheets(x)
@@ -371,7 +371,7 @@ Module modEarthworkXML
             '************************
             If AllToOne = True Then
                 ewkDivisions.Count = 1
-                ewkDivisions.xlSheetName = "EarthworkSummary"
+                ewkDivisions.xlSheetName = SHEET_SUMMARY
                 ReDim ewkDivisions.Division(0 To 0)
                 With ewkDivisions.Division(0)
                     .Count = worksheetCount + 1
@@ -383,7 +383,7 @@ Module modEarthworkXML
                         With .Details(xSheet)
                             .AllStations = True
                             .xlSheetName = arrEarthworkWorksheets(xSheet)
-                            .StartingRow = 6
+                            .StartingRow = DATA_ROW_START_DETAIL
                             If appXL.SetWorksheet(arrEarthworkWorksheets(xSheet)) = False Then
                                 strMessage = "Cannot activate worksheet: " & arrEarthworkWorksheets(xSheet) & " in file: " & xlFileName
                                 MsgBox(strMessage, MsgBoxStyle.Exclamation, myName)
@@ -407,7 +407,7 @@ Module modEarthworkXML
                 '************************
 
                 ewkDivisions.Count = worksheetCount + 1
-                ewkDivisions.xlSheetName = "EarthworkSummary"
+                ewkDivisions.xlSheetName = SHEET_SUMMARY
                 ReDim ewkDivisions.Division(0 To worksheetCount)
                 xSheet_Lb = 0
                 xSheet_Ub = worksheetCount
@@ -418,7 +418,7 @@ Module modEarthworkXML
                         With .Details(0)
                             .AllStations = True
                             .xlSheetName = arrEarthworkWorksheets(xSheet)
-                            .StartingRow = 6
+                            .StartingRow = DATA_ROW_START_DETAIL
                             If appXL.SetWorksheet(arrEarthworkWorksheets(xSheet)) = False Then
                                 strMessage = "Cannot activate worksheet: " & arrEarthworkWorksheets(xSheet) & " in file: " & xlFileName
                                 MsgBox(strMessage, MsgBoxStyle.Exclamation, myName)
@@ -486,7 +486,7 @@ Module modEarthworkXML
             Exit Function
         End If
         If Len(ewkDivisions.xlSheetName) = 0 Then
-            ewkDivisions.xlSheetName = "EarthworkSummary"
+            ewkDivisions.xlSheetName = SHEET_SUMMARY
         End If
         Try
             With appXL
@@ -507,17 +507,17 @@ Module modEarthworkXML
                     Exit Function
                 End If
                 If .WorksheetExists(ewkDivisions.xlSheetName) = False Then
-                    .WorksheetInsert(ewkDivisions.xlSheetName, "Template-Detail")
+                    .WorksheetInsert(ewkDivisions.xlSheetName, TEMPLATE_DETAIL)
                 End If
-                .WorksheetCopy("Template-Summary", ewkDivisions.xlSheetName)
+                .WorksheetCopy(TEMPLATE_SUMMARY, ewkDivisions.xlSheetName)
                 ' Only this call names the summary sheet; the calls after it pass just a cell
                 ' address. The factors go in row 3, which the per-row formulas below reference.
-                .UpdateCell(ewkDivisions.xlSheetName, colSummary.cReducedMarshInFill & 3.ToString, efSummary.efReducedMarshInFill)
-                .UpdateCell(colSummary.cReducedEBSInFill & 3.ToString, efSummary.efReducedEBSInFill)
-                .UpdateCell(colSummary.cExpandedMarshBackFill & 3.ToString, efSummary.efExpandedMarshBackfill)
-                .UpdateCell(colSummary.cExpandedEBSBackfill & 3.ToString, efSummary.efExpandedEBSBackfill)
-                .UpdateCell(colSummary.cExpandedRock & 3.ToString, efSummary.efExpandedRock)
-                .UpdateCell(colSummary.cExpandedFill & 3.ToString, efSummary.efExpandedFill)
+                .UpdateCell(ewkDivisions.xlSheetName, colSummary.cReducedMarshInFill & EXPANSION_FACTOR_ROW_SUMMARY.ToString, efSummary.efReducedMarshInFill)
+                .UpdateCell(colSummary.cReducedEBSInFill & EXPANSION_FACTOR_ROW_SUMMARY.ToString, efSummary.efReducedEBSInFill)
+                .UpdateCell(colSummary.cExpandedMarshBackFill & EXPANSION_FACTOR_ROW_SUMMARY.ToString, efSummary.efExpandedMarshBackfill)
+                .UpdateCell(colSummary.cExpandedEBSBackfill & EXPANSION_FACTOR_ROW_SUMMARY.ToString, efSummary.efExpandedEBSBackfill)
+                .UpdateCell(colSummary.cExpandedRock & EXPANSION_FACTOR_ROW_SUMMARY.ToString, efSummary.efExpandedRock)
+                .UpdateCell(colSummary.cExpandedFill & EXPANSION_FACTOR_ROW_SUMMARY.ToString, efSummary.efExpandedFill)
 
             End With
 
@@ -541,7 +541,7 @@ Module modEarthworkXML
                 Case 1
                     '************************
                     'one summary division
-                    appXL.RowsDelete(9, 14)
+                    appXL.RowsDelete(DIVISION_TEMPLATE_ROW_START, DIVISION_TEMPLATE_ROW_END)
                 Case 2
                     '************************
                     'two summary Divisions
@@ -553,10 +553,10 @@ Module modEarthworkXML
                     ' block to already exist with three detail rows at six-row strides.
                     For d = 3 To ewkDivMax
                         r1 = lastRow
-                        r2 = r1 + 6 - 1
+                        r2 = r1 + DIVISION_TEMPLATE_ROWS - 1
                         With appXL
                             .RowsInsert(r1, r2)
-                            .RowsCopy(9, 14, r1)
+                            .RowsCopy(DIVISION_TEMPLATE_ROW_START, DIVISION_TEMPLATE_ROW_END, r1)
                             r2 -= 1
                             ' The copied rows still carry the Division 2 labels, so the header and
                             ' subtotal cells are relabelled. r2 was lowered by one so it points at
@@ -564,7 +564,7 @@ Module modEarthworkXML
                             .UpdateCell("A" & r1.ToString, "Division " & d.ToString)
                             .UpdateCell("A" & r2.ToString, "Division " & d.ToString & " Subtotal")
                         End With
-                        lastRow += 6
+                        lastRow += DIVISION_TEMPLATE_ROWS
                     Next d
                     '************************
             End Select
@@ -572,7 +572,7 @@ Module modEarthworkXML
             ' lastRow is the first detail row of the current block, row 4 in the first block.
             ' After rows are deleted or inserted it is moved by the same count, so the next block
             ' is still found six rows further down.
-            lastRow = 4
+            lastRow = DATA_ROW_START_SUMMARY
             ' This assumes Division is zero-based, as GetEarthworkDivisions_Express builds it.
             ewkDivMax = UBound(ewkDivisions.Division)
             For r = 0 To ewkDivMax
@@ -619,7 +619,7 @@ Module modEarthworkXML
                             .EndingRow = .EndingRow_Details + 2
                         End With
                 End Select
-                lastRow += 6
+                lastRow += DIVISION_TEMPLATE_ROWS
             Next r
 
             Dim details As String
@@ -674,21 +674,21 @@ Module modEarthworkXML
                         ' Each adjusted volume is the raw volume times the factor in row 3 of the
                         ' same column. These are relative references, so copying the cells to
                         ' another row would move the factor reference with them.
-                        strFormula = "=(" & colSummary.cVolMarshExc & d2 & "*" & colSummary.cReducedMarshInFill & 3.ToString & ")"
+                        strFormula = "=(" & colSummary.cVolMarshExc & d2 & "*" & colSummary.cReducedMarshInFill & EXPANSION_FACTOR_ROW_SUMMARY.ToString & ")"
                         .UpdateCell(colSummary.cReducedMarshInFill & d2, strFormula)
-                        strFormula = "=(" & colSummary.cVolEBS & d2 & "*" & colSummary.cReducedEBSInFill & 3.ToString & ")"
+                        strFormula = "=(" & colSummary.cVolEBS & d2 & "*" & colSummary.cReducedEBSInFill & EXPANSION_FACTOR_ROW_SUMMARY.ToString & ")"
                         .UpdateCell(colSummary.cReducedEBSInFill & d2, strFormula)
-                        strFormula = "=(" & colSummary.cVolMarshExc & d2 & "*" & colSummary.cExpandedMarshBackFill & 3.ToString & ")"
+                        strFormula = "=(" & colSummary.cVolMarshExc & d2 & "*" & colSummary.cExpandedMarshBackFill & EXPANSION_FACTOR_ROW_SUMMARY.ToString & ")"
                         .UpdateCell(colSummary.cExpandedMarshBackFill & d2, strFormula)
-                        strFormula = "=(" & colSummary.cVolEBS & d2 & "*" & colSummary.cExpandedEBSBackfill & 3.ToString & ")"
+                        strFormula = "=(" & colSummary.cVolEBS & d2 & "*" & colSummary.cExpandedEBSBackfill & EXPANSION_FACTOR_ROW_SUMMARY.ToString & ")"
                         .UpdateCell(colSummary.cExpandedEBSBackfill & d2, strFormula)
-                        strFormula = "=(" & colSummary.cVolRockExc & d2 & "*" & colSummary.cExpandedRock & 3.ToString & ")"
+                        strFormula = "=(" & colSummary.cVolRockExc & d2 & "*" & colSummary.cExpandedRock & EXPANSION_FACTOR_ROW_SUMMARY.ToString & ")"
                         .UpdateCell(colSummary.cExpandedRock & d2, strFormula)
 
                         .SumColumn(xlSheetDetails & "!" & colDetail.cVolFill, i1, i2, d2, colSummary.cUnexpandedFill)
                         ' Expanded fill is unexpanded fill less expanded rock, times the row 3
                         ' fill factor, for example (800 - 100) × 1.25 = 875.
-                        strFormula = "=((" & colSummary.cUnexpandedFill & d2 & "-" & colSummary.cExpandedRock & d2 & ")*" & colSummary.cExpandedFill & 3.ToString & ")"
+                        strFormula = "=((" & colSummary.cUnexpandedFill & d2 & "-" & colSummary.cExpandedRock & d2 & ")*" & colSummary.cExpandedFill & EXPANSION_FACTOR_ROW_SUMMARY.ToString & ")"
                         .UpdateCell(colSummary.cExpandedFill & d2, strFormula)
 
                         ' The mass ordinate is material less the bracketed expanded-fill group,
