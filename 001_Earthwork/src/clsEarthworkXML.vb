@@ -537,7 +537,7 @@ Public Class clsEarthworkXML
 
         ' The 23 columns (0 to 22) are reused for every row. Each branch below assigns every
         ' index, so nothing carries over from the previous section.
-        Dim xSectionColumns(22) As String
+        Dim xSectionColumns(ColumnIDs_Detail.LastColumn) As String
         Dim startFill, stopFill, currFill As String
         Dim startBackfillEBS As String
         Dim startBackfillEBSMarsh As String
@@ -603,35 +603,35 @@ Public Class clsEarthworkXML
                                 formulaCutStation = cAlg.GetStationString(myAlg, xSectData.xStation, True, 0)
                             End If
 
-                            xSectionColumns(0) = formulaCutStation  'StationFormula
-                            xSectionColumns(1) = xSectData.xStation.ToString  'Station
-                            xSectionColumns(3) = xSectData.xMaterial_Common.mArea.ToString  'AreaCut
+                            xSectionColumns(ColumnIDs_Detail.cStation) = formulaCutStation  'StationFormula
+                            xSectionColumns(ColumnIDs_Detail.cRealStation) = xSectData.xStation.ToString  'Station
+                            xSectionColumns(ColumnIDs_Detail.cAreaCut) = xSectData.xMaterial_Common.mArea.ToString  'AreaCut
                             ' The salvaged area is always written as 0.
-                            xSectionColumns(4) = "0"  'AreaSalvaged
-                            xSectionColumns(5) = xSectData.xMaterial_Embankment.mArea.ToString  'areaFill
-                            xSectionColumns(6) = xSectData.xMaterial_MarshExc.mArea.ToString  'areaMarshExc
-                            xSectionColumns(7) = xSectData.xMaterial_RockExc.mArea.ToString  'areaRockExc
-                            xSectionColumns(8) = xSectData.xMaterial_EBS.mArea.ToString  'areaEbs
+                            xSectionColumns(ColumnIDs_Detail.cAreaSalvaged) = "0"  'AreaSalvaged
+                            xSectionColumns(ColumnIDs_Detail.cAreaFill) = xSectData.xMaterial_Embankment.mArea.ToString  'areaFill
+                            xSectionColumns(ColumnIDs_Detail.cAreaMarshExc) = xSectData.xMaterial_MarshExc.mArea.ToString  'areaMarshExc
+                            xSectionColumns(ColumnIDs_Detail.cAreaRockExc) = xSectData.xMaterial_RockExc.mArea.ToString  'areaRockExc
+                            xSectionColumns(ColumnIDs_Detail.cAreaEBS) = xSectData.xMaterial_EBS.mArea.ToString  'areaEbs
 
                             If isFirstRow Then 'Don't average the first Row
 
                                 ' The first written row has no earlier row to average with, so all
                                 ' distances, volumes and running totals start at zero.
-                                xSectionColumns(2) = "0"  'station Distance
-                                xSectionColumns(9) = "0"  'volCut
-                                xSectionColumns(10) = "0"  'volSalvaged
-                                xSectionColumns(11) = "0"  'volFill
-                                xSectionColumns(12) = "0"  'volMarshExc
-                                xSectionColumns(13) = "0"  'volRockExc
-                                xSectionColumns(14) = "0"  'volEbs
-                                xSectionColumns(15) = "0"  'expandedCut
-                                xSectionColumns(16) = "0"  'expandedFill
-                                xSectionColumns(17) = "0"  'expandedMarshExcInFill
-                                xSectionColumns(18) = "0"  'expandedRockExc
-                                xSectionColumns(19) = "0"  'expandedEBSinFill
-                                xSectionColumns(20) = "0"  'reducedMarshExcInFill
-                                xSectionColumns(21) = "0"  'reducedEBSinFill
-                                xSectionColumns(22) = "0"  'massOrdinate
+                                xSectionColumns(ColumnIDs_Detail.cDistance) = "0"  'station Distance
+                                xSectionColumns(ColumnIDs_Detail.cVolCut) = "0"  'volCut
+                                xSectionColumns(ColumnIDs_Detail.cVolSalvaged) = "0"  'volSalvaged
+                                xSectionColumns(ColumnIDs_Detail.cVolFill) = "0"  'volFill
+                                xSectionColumns(ColumnIDs_Detail.cVolMarshExc) = "0"  'volMarshExc
+                                xSectionColumns(ColumnIDs_Detail.cVolRockExc) = "0"  'volRockExc
+                                xSectionColumns(ColumnIDs_Detail.cVolEBS) = "0"  'volEbs
+                                xSectionColumns(ColumnIDs_Detail.cExpandedCut) = "0"  'expandedCut
+                                xSectionColumns(ColumnIDs_Detail.cExpandedFill) = "0"  'expandedFill
+                                xSectionColumns(ColumnIDs_Detail.cExpandedMarshBackFill) = "0"  'expandedMarshExcInFill
+                                xSectionColumns(ColumnIDs_Detail.cExpandedRock) = "0"  'expandedRockExc
+                                xSectionColumns(ColumnIDs_Detail.cExpandedEBSBackfill) = "0"  'expandedEBSinFill
+                                xSectionColumns(ColumnIDs_Detail.cReducedMarshInFill) = "0"  'reducedMarshExcInFill
+                                xSectionColumns(ColumnIDs_Detail.cReducedEBSInFill) = "0"  'reducedEBSinFill
+                                xSectionColumns(ColumnIDs_Detail.cMassOrd) = "0"  'massOrdinate
 
                                 isFirstRow = False
 
@@ -644,28 +644,28 @@ Public Class clsEarthworkXML
                                 ' written row's station, for example
                                 ' "=<RealStation>7-<RealStation>6". Rows for skipped sections are
                                 ' never referenced.
-                                xSectionColumns(2) = "=" & colDetail.cRealStation & startFill & "-" & colDetail.cRealStation & stopFill ' stationDistance
+                                xSectionColumns(ColumnIDs_Detail.cDistance) = "=" & colDetail.cRealStation & startFill & "-" & colDetail.cRealStation & stopFill ' stationDistance
 
                                 ' This is the average-end volume: the mean of the previous and
                                 ' current areas, times the row's distance, divided by 27. For
                                 ' example, areas 100 and 140 over a distance of 50 give 120 * 50 /
                                 ' 27 ≈ 222.2.
-                                xSectionColumns(9) = "=AVERAGE(" & colDetail.cAreaCut & stopFill & ":" & colDetail.cAreaCut & startFill & ")*(" & colDetail.cDistance & _
+                                xSectionColumns(ColumnIDs_Detail.cVolCut) = "=AVERAGE(" & colDetail.cAreaCut & stopFill & ":" & colDetail.cAreaCut & startFill & ")*(" & colDetail.cDistance & _
                                                     startFill & ")/27"   'VolCut
 
-                                xSectionColumns(10) = "=AVERAGE(" & colDetail.cAreaSalvaged & stopFill & ":" & colDetail.cAreaSalvaged & startFill & ")*(" & _
+                                xSectionColumns(ColumnIDs_Detail.cVolSalvaged) = "=AVERAGE(" & colDetail.cAreaSalvaged & stopFill & ":" & colDetail.cAreaSalvaged & startFill & ")*(" & _
                                                     colDetail.cDistance & startFill & ")/27"  'volSalvaged
 
-                                xSectionColumns(11) = "=AVERAGE(" & colDetail.cAreaFill & stopFill & ":" & colDetail.cAreaFill & startFill & ")*(" & _
+                                xSectionColumns(ColumnIDs_Detail.cVolFill) = "=AVERAGE(" & colDetail.cAreaFill & stopFill & ":" & colDetail.cAreaFill & startFill & ")*(" & _
                                                     colDetail.cDistance & startFill & ")/27"  'volFill
 
-                                xSectionColumns(12) = "=AVERAGE(" & colDetail.cAreaMarshExc & stopFill & ":" & colDetail.cAreaMarshExc & startFill & ")*(" & _
+                                xSectionColumns(ColumnIDs_Detail.cVolMarshExc) = "=AVERAGE(" & colDetail.cAreaMarshExc & stopFill & ":" & colDetail.cAreaMarshExc & startFill & ")*(" & _
                                                     colDetail.cDistance & startFill & ")/27"  'volMarshExc
 
-                                xSectionColumns(13) = "=AVERAGE(" & colDetail.cAreaRockExc & stopFill & ":" & colDetail.cAreaRockExc & startFill & ")*(" & _
+                                xSectionColumns(ColumnIDs_Detail.cVolRockExc) = "=AVERAGE(" & colDetail.cAreaRockExc & stopFill & ":" & colDetail.cAreaRockExc & startFill & ")*(" & _
                                                     colDetail.cDistance & startFill & ")/27"  'volRockExc
 
-                                xSectionColumns(14) = "=AVERAGE(" & colDetail.cAreaEBS & stopFill & ":" & colDetail.cAreaEBS & startFill & ")*(" & colDetail.cDistance & _
+                                xSectionColumns(ColumnIDs_Detail.cVolEBS) = "=AVERAGE(" & colDetail.cAreaEBS & stopFill & ":" & colDetail.cAreaEBS & startFill & ")*(" & colDetail.cDistance & _
                                                     startFill & ")/27"  'volEbs
 
 
@@ -678,7 +678,7 @@ Public Class clsEarthworkXML
                                 'massOrdinate Formula=(volumeCutStation-volumeSalvagedStation-((volumeFillStation-(volumeRockExcStation* _
                                 '                   expansionFactorRock))*expansionFactorFill)-reducedMarshExcInFill-reducedEBSinFill)+massOrdinatePrevious
 
-                                xSectionColumns(15) = "=" & colDetail.cVolCut & startFill & "*" & _
+                                xSectionColumns(ColumnIDs_Detail.cExpandedCut) = "=" & colDetail.cVolCut & startFill & "*" & _
                                             colDetail.cExpandedCut & EXPANSION_FACTOR_ROW_DETAIL.ToString & "+" & colDetail.cExpandedCut & stopFill
 
                                 ' Each expanded and reduced column adds the current row's term to
@@ -690,28 +690,28 @@ Public Class clsEarthworkXML
                                 ' This "=(" supplies the opening bracket that pairs with the
                                 ' unmatched ")" inside currFill. The two strings only balance when
                                 ' joined here.
-                                xSectionColumns(16) = "=(" & currFill & "+" & colDetail.cExpandedFill & stopFill
+                                xSectionColumns(ColumnIDs_Detail.cExpandedFill) = "=(" & currFill & "+" & colDetail.cExpandedFill & stopFill
 
                                 startBackfillEBSMarsh = colDetail.cVolMarshExc & startFill & "*" & _
                                             colDetail.cExpandedMarshBackFill & EXPANSION_FACTOR_ROW_DETAIL.ToString
-                                xSectionColumns(17) = "=" & startBackfillEBSMarsh & "+" & colDetail.cExpandedMarshBackFill & stopFill
+                                xSectionColumns(ColumnIDs_Detail.cExpandedMarshBackFill) = "=" & startBackfillEBSMarsh & "+" & colDetail.cExpandedMarshBackFill & stopFill
 
-                                xSectionColumns(18) = "=" & colDetail.cVolRockExc & startFill & "*" & _
+                                xSectionColumns(ColumnIDs_Detail.cExpandedRock) = "=" & colDetail.cVolRockExc & startFill & "*" & _
                                             colDetail.cExpandedRock & EXPANSION_FACTOR_ROW_DETAIL.ToString & "+" & colDetail.cExpandedRock & stopFill
 
                                 startBackfillEBS = colDetail.cVolEBS & startFill & "*" & _
                                             colDetail.cExpandedEBSBackfill & EXPANSION_FACTOR_ROW_DETAIL.ToString
-                                xSectionColumns(19) = "=" & startBackfillEBS & "+" & colDetail.cExpandedEBSBackfill & stopFill
+                                xSectionColumns(ColumnIDs_Detail.cExpandedEBSBackfill) = "=" & startBackfillEBS & "+" & colDetail.cExpandedEBSBackfill & stopFill
 
                                 ' startEBS holds the reduced marsh term and stopEBS the reduced
                                 ' EBS term. Both are reused in the mass ordinate below.
                                 startEBS = colDetail.cVolMarshExc & startFill & "*" & _
                                             colDetail.cReducedMarshInFill & EXPANSION_FACTOR_ROW_DETAIL.ToString
-                                xSectionColumns(20) = "=" & startEBS & "+" & colDetail.cReducedMarshInFill & stopFill
+                                xSectionColumns(ColumnIDs_Detail.cReducedMarshInFill) = "=" & startEBS & "+" & colDetail.cReducedMarshInFill & stopFill
 
                                 stopEBS = colDetail.cVolEBS & startFill & "*" & _
                                             colDetail.cReducedEBSInFill & EXPANSION_FACTOR_ROW_DETAIL.ToString
-                                xSectionColumns(21) = "=" & stopEBS & "+" & colDetail.cReducedEBSInFill & stopFill
+                                xSectionColumns(ColumnIDs_Detail.cReducedEBSInFill) = "=" & stopEBS & "+" & colDetail.cReducedEBSInFill & stopFill
 
 
                                 'Start calculating Mass Ordinate
@@ -744,7 +744,7 @@ Public Class clsEarthworkXML
                                 ' mass ordinate is then added, so the column is a running total.
                                 strCrossSectionEarthWorkFormula = strCrossSectionEarthWorkFormula & ")+" & colDetail.cMassOrd & stopFill & ")"
 
-                                xSectionColumns(22) = strCrossSectionEarthWorkFormula
+                                xSectionColumns(ColumnIDs_Detail.cMassOrd) = strCrossSectionEarthWorkFormula
 
                             End If
 
@@ -766,7 +766,7 @@ Public Class clsEarthworkXML
             If listRowIndex > DATA_ROW_START_DETAIL Then 'add 2 empty rowse
                 ReDim xSectionColumns(0)
                 ' ReDim without Preserve clears every entry, so the rows below come out blank.
-                ReDim xSectionColumns(22)
+                ReDim xSectionColumns(ColumnIDs_Detail.LastColumn)
 
                 ' The bounds are inclusive, so this loop writes three blank rows.
                 For lineNo As Integer = listRowIndex To listRowIndex + 2
@@ -780,12 +780,12 @@ Public Class clsEarthworkXML
                 'rockExcTot Formula=Sum ("and letter volumeRockExc" & rowStart - stopRow)
                 'ebsTot Formula=Sum ("and letter volumeEbs" & rowStart - stopRow)
 
-                xSectionColumns(9) = "=SUM(" & colDetail.cVolCut & DATA_ROW_START_DETAIL.ToString & ":" & colDetail.cVolCut & previousRowIndex.ToString & ")"
-                xSectionColumns(10) = "=SUM(" & colDetail.cVolSalvaged & DATA_ROW_START_DETAIL.ToString & ":" & colDetail.cVolSalvaged & previousRowIndex.ToString & ")"
-                xSectionColumns(11) = "=SUM(" & colDetail.cVolFill & DATA_ROW_START_DETAIL.ToString & ":" & colDetail.cVolFill & previousRowIndex.ToString & ")"
-                xSectionColumns(12) = "=SUM(" & colDetail.cVolMarshExc & DATA_ROW_START_DETAIL.ToString & ":" & colDetail.cVolMarshExc & previousRowIndex.ToString & ")"
-                xSectionColumns(13) = "=SUM(" & colDetail.cVolRockExc & DATA_ROW_START_DETAIL.ToString & ":" & colDetail.cVolRockExc & previousRowIndex.ToString & ")"
-                xSectionColumns(14) = "=SUM(" & colDetail.cVolEBS & DATA_ROW_START_DETAIL.ToString & ":" & colDetail.cVolEBS & previousRowIndex.ToString & ")"
+                xSectionColumns(ColumnIDs_Detail.cVolCut) = "=SUM(" & colDetail.cVolCut & DATA_ROW_START_DETAIL.ToString & ":" & colDetail.cVolCut & previousRowIndex.ToString & ")"
+                xSectionColumns(ColumnIDs_Detail.cVolSalvaged) = "=SUM(" & colDetail.cVolSalvaged & DATA_ROW_START_DETAIL.ToString & ":" & colDetail.cVolSalvaged & previousRowIndex.ToString & ")"
+                xSectionColumns(ColumnIDs_Detail.cVolFill) = "=SUM(" & colDetail.cVolFill & DATA_ROW_START_DETAIL.ToString & ":" & colDetail.cVolFill & previousRowIndex.ToString & ")"
+                xSectionColumns(ColumnIDs_Detail.cVolMarshExc) = "=SUM(" & colDetail.cVolMarshExc & DATA_ROW_START_DETAIL.ToString & ":" & colDetail.cVolMarshExc & previousRowIndex.ToString & ")"
+                xSectionColumns(ColumnIDs_Detail.cVolRockExc) = "=SUM(" & colDetail.cVolRockExc & DATA_ROW_START_DETAIL.ToString & ":" & colDetail.cVolRockExc & previousRowIndex.ToString & ")"
+                xSectionColumns(ColumnIDs_Detail.cVolEBS) = "=SUM(" & colDetail.cVolEBS & DATA_ROW_START_DETAIL.ToString & ":" & colDetail.cVolEBS & previousRowIndex.ToString & ")"
 
                 myOutput.CSV_WriteTableRow(xSectionColumns, False)
             End If
