@@ -163,7 +163,7 @@ Friend Class clsAlign
             SplitStationString(stnInput, strStation, iSection)
             rStation = GetRawStation(iAlg, strStation, iSection)
 
-            If cMath.IsZero(rStation, 0.00001) Or rStation < iAlg.StartingStation Then
+            If cMath.IsZero(rStation, clsMath.ZERO) Or rStation < iAlg.StartingStation Then
                 rStation = iAlg.StartingStation
                 If iAlg.StationEquations.Count = 0 Then
                     iSection = 0
@@ -201,7 +201,7 @@ Friend Class clsAlign
             SplitStationString(stnInput, strStation, iSection)
             rStation = GetRawStation(iAlg, strStation, iSection)
 
-            If cMath.IsZero(rStation, 0.00001) Or rStation > iAlg.EndingStation Then
+            If cMath.IsZero(rStation, clsMath.ZERO) Or rStation > iAlg.EndingStation Then
                 rStation = iAlg.EndingStation
                 If iAlg.StationEquations.Count = 0 Then
                     iSection = 0
@@ -320,7 +320,7 @@ Friend Class clsAlign
             dRemainder = System.Math.IEEERemainder(rStation, dRoundOff)
 
             Select Case True
-                Case cMath.IsZero(dRemainder, 0.00001)
+                Case cMath.IsZero(dRemainder, clsMath.ZERO)
                     dPlaces = dRoundOff
                 Case dRemainder < 0
                     dPlaces = Math.Abs(dRemainder)
@@ -415,7 +415,7 @@ Friend Class clsAlign
             Select Case True
                 ' An exact multiple still moves a full step, so 150 becomes 155; the result always
                 ' lies past the input.
-                Case cMath.IsZero(Remainder, 0.00001)
+                Case cMath.IsZero(Remainder, clsMath.ZERO)
                     dPlaces = dRoundOff
                 Case Remainder < 0
                     dPlaces = Math.Abs(Remainder)
@@ -963,7 +963,7 @@ Friend Class clsAlign
             ' Rounded to two places and written by Double.ToString, which drops trailing zeros:
             ' 1200 gives "1200" and 1234.5 gives "1234.5". The "+" position is found from ".",
             ' so the number is written with a period whatever the current culture.
-            Dim sStation As String = Math.Round(dNewStation, 2).ToString(Globalization.CultureInfo.InvariantCulture)
+            Dim sStation As String = Math.Round(dNewStation, PREC_STATION).ToString(Globalization.CultureInfo.InvariantCulture)
 
             ' Metric puts "+" before the last three whole digits and imperial before the last two.
             ' Imperial 1234.5 gives "12+34.5", and 152.494 gives "1+52.49" and then "01+52.49".

@@ -975,7 +975,7 @@ Public Class clsMath
 
     '  Circle
     Public Function AreaCircle(ByVal Radius As Double) As Double
-        AreaCircle = 3.14159265358979 * Math.Pow(Radius, 2)
+        AreaCircle = PIx1 * Math.Pow(Radius, 2)
     End Function
 
     Public Function CircumferenceCircle(ByVal Radius As Double) As Double
