@@ -1084,7 +1084,7 @@ Friend Class clsAlign
     ''' See if the alignment has a site
     ''' </summary>
     ''' <param name="inAlg">Alignment</param>
-    ''' <returns>Returns True if no site, true if the site property can not be accessed, falso otherwise</returns>
+    ''' <returns>Returns True if no site, true if the site property can not be accessed, false otherwise</returns>
     ''' <remarks></remarks>
     Public Function IsSiteless(ByVal inAlg As Land.AeccAlignment) As Boolean
         IsSiteless = True
@@ -1382,8 +1382,8 @@ Friend Class clsAlign
         Dim strAlgName As String = LCase(algName)
 
         Try
-            ' Searches only the cached collections, which stay empty until GetAlignemts or
-            ' GetAlignemts_Siteless fill them. Case-insensitive; siteless entries come first.
+            ' Searches only the cached collections, which stay empty until GetAlignments or
+            ' GetAlignments_Siteless fill them. Case-insensitive; siteless entries come first.
             If algCount_Siteless > 0 Then
                 For Each alg In mAlgCollection_Siteless
                     ls = LCase(alg.Name)
@@ -1665,7 +1665,7 @@ Friend Class clsAlign
     ''' <param name="SuperOnly">Only return alignments that have superelevation (default false)</param>
     ''' <returns>C3D Alignment collection's reference count</returns>
     ''' <remarks>Calling method expected to have a "try-catch" structure</remarks>
-    Public Function GetAlignemts(ByRef inSite As Land.AeccSite, _
+    Public Function GetAlignments(ByRef inSite As Land.AeccSite, _
                                  Optional ByVal ResetCollection As Boolean = False, _
                                  Optional ByVal SuperOnly As Boolean = False) As Integer
         Dim alg As Land.AeccAlignment
@@ -1680,7 +1680,7 @@ Friend Class clsAlign
             ' in this call.
             algCount = 0
             If inSite.Alignments.Count = 0 Then
-                GetAlignemts = 0
+                GetAlignments = 0
                 Exit Try
             End If
             For Each alg In inSite.Alignments
@@ -1701,7 +1701,7 @@ Friend Class clsAlign
         Finally
             alg = Nothing
             ' Set in Finally, so an error still returns the count reached; a Nothing site gives 0.
-            GetAlignemts = algCount
+            GetAlignments = algCount
         End Try
 
     End Function
@@ -1714,7 +1714,7 @@ Friend Class clsAlign
     ''' <param name="SuperOnly">Only return alignments that have superelevation (default false)</param>
     ''' <returns>C3D Alignment collection's reference count</returns>
     ''' <remarks>Calling method expected to have a "try-catch" structure</remarks>
-    Friend Function GetAlignemts_Siteless(ByRef inDoc As UiLand.IAeccDocument, _
+    Friend Function GetAlignments_Siteless(ByRef inDoc As UiLand.IAeccDocument, _
                                           Optional ByVal ResetCollection As Boolean = False, _
                                           Optional ByVal SuperOnly As Boolean = False) As Integer
         Dim alg As Land.AeccAlignment
@@ -1725,7 +1725,7 @@ Friend Class clsAlign
             End If
             algCount_Siteless = 0
             If inDoc.AlignmentsSiteless.Count = 0 Then
-                GetAlignemts_Siteless = 0
+                GetAlignments_Siteless = 0
                 Exit Try
             End If
             For Each alg In modACAD_DocEvent.aeccDoc.AlignmentsSiteless
@@ -1747,7 +1747,7 @@ Friend Class clsAlign
         Finally
             alg = Nothing
             ' Set in Finally, so an error still returns the count reached.
-            GetAlignemts_Siteless = algCount_Siteless
+            GetAlignments_Siteless = algCount_Siteless
         End Try
     End Function
 

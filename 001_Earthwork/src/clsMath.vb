@@ -493,18 +493,18 @@ Public Class clsMath
 
     Public Function DistancePointToLineString2D(ByVal TestPt As pt3D, ByVal LinePts() As pt3D, ByRef intPoint As pt3D, ByRef WhatSide As LineSide) As Double
         Dim i As Integer
-        Dim frist_i As Integer
+        Dim first_i As Integer
         Dim last_i As Integer
         Dim distMin As Double
         Dim dist As Double
         Dim TempintPoint As pt2D
 
-        frist_i = LBound(LinePts)
+        first_i = LBound(LinePts)
         last_i = UBound(LinePts)
 
         Dim LinePts2D(last_i) As pt2D
 
-        For i = frist_i To last_i
+        For i = first_i To last_i
             LinePts2D(i) = ConvertPt3dToPt2d(LinePts(i))
         Next i
 
@@ -512,13 +512,13 @@ Public Class clsMath
 
         Dim P2D As pt2D = ConvertPt3dToPt2d(TestPt)
 
-        distMin = DistancePointToLine2D(P2D, LinePts2D(frist_i), LinePts2D(frist_i + 1), TempintPoint)
+        distMin = DistancePointToLine2D(P2D, LinePts2D(first_i), LinePts2D(first_i + 1), TempintPoint)
         ' Z is dropped and ConvertPt2dToPt3d defaults it to 0, so intPoint always comes back with
         ' Z = 0.
         intPoint = ConvertPt2dToPt3d(TempintPoint)
-        WhatSide = WhatSideIsPointOn(LinePts2D(frist_i), LinePts2D(frist_i + 1), P2D)
+        WhatSide = WhatSideIsPointOn(LinePts2D(first_i), LinePts2D(first_i + 1), P2D)
 
-        For i = frist_i + 1 To last_i
+        For i = first_i + 1 To last_i
             dist = Math.Min(distMin, DistancePointToLine2D(P2D, LinePts2D(i), LinePts2D(i + 1), TempintPoint))
             If dist < distMin Then
                 distMin = dist
@@ -663,8 +663,8 @@ Public Class clsMath
         Dim ya As Double
         Dim za As Double
         ' The directions of the two lines, from each start to its end.
-        Dim Dir1 As pt3D = VectorSubract3D(Line1_Start, Line1_End)
-        Dim Dir2 As pt3D = VectorSubract3D(Line2_Start, Line2_End)
+        Dim Dir1 As pt3D = VectorSubtract3D(Line1_Start, Line1_End)
+        Dim Dir2 As pt3D = VectorSubtract3D(Line2_Start, Line2_End)
 
         LenLine1 = Math.Sqrt((Dir1.X * Dir1.X) + (Dir1.Y * Dir1.Y) + (Dir1.Z * Dir1.Z))
         LenLine2 = Math.Sqrt((Dir2.X * Dir2.X) + (Dir2.Y * Dir2.Y) + (Dir2.Z * Dir2.Z))
@@ -717,15 +717,15 @@ Public Class clsMath
     ''' <summary>
     ''' The result is Vector2 minus Vector1, the vector from Vector1 to Vector2.
     ''' </summary>
-    Public Function VectorSubract2D(ByVal Vector1 As pt2D, ByVal Vector2 As pt2D) As pt2D
-        VectorSubract2D.X = Vector2.X - Vector1.X
-        VectorSubract2D.Y = Vector2.Y - Vector1.Y
+    Public Function VectorSubtract2D(ByVal Vector1 As pt2D, ByVal Vector2 As pt2D) As pt2D
+        VectorSubtract2D.X = Vector2.X - Vector1.X
+        VectorSubtract2D.Y = Vector2.Y - Vector1.Y
     End Function
 
-    Public Function VectorSubract3D(ByVal Vector1 As pt3D, ByVal Vector2 As pt3D) As pt3D
-        VectorSubract3D.X = Vector2.X - Vector1.X
-        VectorSubract3D.Y = Vector2.Y - Vector1.Y
-        VectorSubract3D.Z = Vector2.Z - Vector1.Z
+    Public Function VectorSubtract3D(ByVal Vector1 As pt3D, ByVal Vector2 As pt3D) As pt3D
+        VectorSubtract3D.X = Vector2.X - Vector1.X
+        VectorSubtract3D.Y = Vector2.Y - Vector1.Y
+        VectorSubtract3D.Z = Vector2.Z - Vector1.Z
     End Function
 
     ''' <summary>
@@ -816,7 +816,7 @@ Public Class clsMath
 
         ' The normal is the cross product of the first two edges, so it holds wherever the
         ' polygon's plane lies.
-        NormVector = VectorCrossProduct3D(VectorSubract3D(points(0), points(0 + 1)), VectorSubract3D(points(0 + 1), points(0 + 2)))
+        NormVector = VectorCrossProduct3D(VectorSubtract3D(points(0), points(0 + 1)), VectorSubtract3D(points(0 + 1), points(0 + 2)))
         ProjectionA = Math.Abs(NormVector.X)
         ProjectionB = Math.Abs(NormVector.Y)
         ProjectionC = Math.Abs(NormVector.Z)

@@ -18,7 +18,7 @@ Module modEarthworkXML
     Public moDetail As MassOrdinateFactors
     Public moSummary As MassOrdinateFactors
 
-    Public cEarthwwork As clsEarthworkXML
+    Public cEarthwork As clsEarthworkXML
 
     Public appXL As clsApp_Excel
     Public xlTemplateName As String
@@ -65,7 +65,7 @@ Module modEarthworkXML
             End If
 
             'get alignment
-            myAlgNode = cEarthwwork.GetNode_Alignment(xDoc)
+            myAlgNode = cEarthwork.GetNode_Alignment(xDoc)
             If myAlgNode Is Nothing Then
                 strMessage = "Cannot get Alignment XML Node"
                 MsgBox(strMessage, MsgBoxStyle.Exclamation, myName)
@@ -74,7 +74,7 @@ Module modEarthworkXML
             End If
 
             myAlgInfo.algName = ""
-            If cEarthwwork.AlignmentAttributes(myAlgNode, myAlgInfo.algName, myAlgInfo.dStartingStation, myAlgInfo.dEndingStation) = False Then
+            If cEarthwork.AlignmentAttributes(myAlgNode, myAlgInfo.algName, myAlgInfo.dStartingStation, myAlgInfo.dEndingStation) = False Then
                 strMessage = "Cannot get Alignment XML Attributes"
                 MsgBox(strMessage, MsgBoxStyle.Exclamation, myName)
                 myLog.WriteError(strMessage, MY_MOD_NAME, myName)
@@ -172,7 +172,7 @@ Module modEarthworkXML
             End If
 
             'get alignment
-            myAlgNode = cEarthwwork.GetNode_Alignment(xDoc)
+            myAlgNode = cEarthwork.GetNode_Alignment(xDoc)
             If myAlgNode Is Nothing Then
                 strMessage = "Cannot get Alignment XML Node"
                 MsgBox(strMessage, MsgBoxStyle.Exclamation, myName)
@@ -181,7 +181,7 @@ Module modEarthworkXML
             End If
 
             myAlgInfo.algName = ""
-            If cEarthwwork.AlignmentAttributes(myAlgNode, myAlgInfo.algName, myAlgInfo.dStartingStation, myAlgInfo.dEndingStation) = False Then
+            If cEarthwork.AlignmentAttributes(myAlgNode, myAlgInfo.algName, myAlgInfo.dStartingStation, myAlgInfo.dEndingStation) = False Then
                 strMessage = "Cannot get Alignment XML Attributes"
                 MsgBox(strMessage, MsgBoxStyle.Exclamation, myName)
                 myLog.WriteError(strMessage, MY_MOD_NAME, myName)
@@ -215,7 +215,7 @@ Module modEarthworkXML
                 End If
             End If
 
-            myCrossSectionsNode = cEarthwwork.GetNode_CrossSections(myAlgNode)
+            myCrossSectionsNode = cEarthwork.GetNode_CrossSections(myAlgNode)
             If myCrossSectionsNode Is Nothing Then
                 strMessage = "Cannot get Cross Section XML Node"
                 MsgBox(strMessage, MsgBoxStyle.Exclamation, myName)
@@ -224,7 +224,7 @@ Module modEarthworkXML
             End If
 
             myCrossSec.xName = ""
-            If cEarthwwork.CrossSectionsAttributes(myCrossSectionsNode, myCrossSec.xName, myCrossSec.xStartingStation, myCrossSec.xEndingStation) = False Then
+            If cEarthwork.CrossSectionsAttributes(myCrossSectionsNode, myCrossSec.xName, myCrossSec.xStartingStation, myCrossSec.xEndingStation) = False Then
                 strMessage = "Cannot get Cross Section XML Attributes"
                 MsgBox(strMessage, MsgBoxStyle.Exclamation, myName)
                 myLog.WriteError(strMessage, MY_MOD_NAME, myName)
@@ -233,7 +233,7 @@ Module modEarthworkXML
 
             ' Cross sections are filtered to the station range worked out above, and the detail
             ' mass-ordinate flags are passed along.
-            If cEarthwwork.ProcessCrossSections(myCrossSectionsNode, dStartingStation, dEndingStation, strRptFile, UseAlgObject, moDetail.UseMarsh, moDetail.UseEBS, moDetail.BackfillMarsh, moDetail.BackfillEBS) = False Then
+            If cEarthwork.ProcessCrossSections(myCrossSectionsNode, dStartingStation, dEndingStation, strRptFile, UseAlgObject, moDetail.UseMarsh, moDetail.UseEBS, moDetail.BackfillMarsh, moDetail.BackfillEBS) = False Then
                 strMessage = "Error processing XML Cross Sections"
                 MsgBox(strMessage, MsgBoxStyle.Exclamation, myName)
                 myLog.WriteError(strMessage, MY_MOD_NAME, myName)

@@ -60,7 +60,7 @@ Module modStartup
             End With
 
             appXL = New clsApp_Excel
-            cEarthwwork = New clsEarthworkXML
+            cEarthwork = New clsEarthworkXML
 
             SetColumns()
 
@@ -121,7 +121,7 @@ Module modStartup
             End With
 
             appXL = New clsApp_Excel
-            cEarthwwork = New clsEarthworkXML
+            cEarthwork = New clsEarthworkXML
 
             SetColumns()
 
@@ -174,7 +174,7 @@ Module modStartup
             End With
 
             appXL = New clsApp_Excel
-            cEarthwwork = New clsEarthworkXML
+            cEarthwork = New clsEarthworkXML
 
             SetColumns()
 
@@ -333,7 +333,7 @@ Module modStartup
         Finally
             'force cleanup of datasets
             appXL = Nothing
-            cEarthwwork = Nothing
+            cEarthwork = Nothing
 
             myLog = Nothing
             myIO = Nothing

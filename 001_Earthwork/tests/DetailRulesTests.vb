@@ -13,7 +13,7 @@ Public Class DetailRulesTests
             myLog.OpenFile_ForWrite("")
         End If
         appXL = New clsApp_Excel
-        cEarthwwork = New clsEarthworkXML
+        cEarthwork = New clsEarthworkXML
         SetColumns()
         xlTemplateName = Path.Combine(Path.GetDirectoryName(GetType(clsImportSOE).Assembly.Location), "EarthworkTemplate.xlsx")
     End Sub
@@ -36,7 +36,7 @@ Public Class DetailRulesTests
             "<MaterialCrossSect name='Embankment' area='40' volume='0'/>" &
             "</MaterialCrossSects></CrossSect>")
         Dim data As clsEarthworkXML.XSectionData
-        Assert.True(cEarthwwork.CrossSectionAttributes(sect, data))
+        Assert.True(cEarthwork.CrossSectionAttributes(sect, data))
         Assert.Equal(100.0, data.xStation)
         Assert.Equal(70.0, data.xMaterial_Common.mArea)      ' cut common less marsh bottom and rock
         Assert.Equal(18.0, data.xMaterial_MarshExc.mArea)    ' marsh exc plus marsh bottom less its limits
@@ -45,16 +45,16 @@ Public Class DetailRulesTests
         Assert.Equal(40.0, data.xMaterial_Embankment.mArea)
 
         ' A section without its three attributes is refused.
-        Assert.False(cEarthwwork.CrossSectionAttributes(Node("<CrossSect name='x' sta='1'><a/></CrossSect>"), data))
+        Assert.False(cEarthwork.CrossSectionAttributes(Node("<CrossSect name='x' sta='1'><a/></CrossSect>"), data))
     End Sub
 
     <Fact>
     Public Sub OnlySectionsInTheStationRangeAreWritten()
         Dim doc As New XmlDocument
         doc.Load(DataFile("ReportA.xml"))
-        Dim sects = cEarthwwork.GetNode_CrossSections(cEarthwwork.GetNode_Alignment(doc))
+        Dim sects = cEarthwork.GetNode_CrossSections(cEarthwork.GetNode_Alignment(doc))
         Dim csv = Path.Combine(NewFolder(), "detail.csv")
-        Assert.True(cEarthwwork.ProcessCrossSections(sects, 50, 200, csv))
+        Assert.True(cEarthwork.ProcessCrossSections(sects, 50, 200, csv))
         Dim rows = File.ReadAllLines(csv).Select(Function(l) l.Split(","c)).Where(Function(f) f(0) <> "").ToList()
         Assert.Equal({"01+00", "02+00"}, rows.Select(Function(f) f(0)))
         Assert.Equal("0", rows(0)(9))                          ' the first row in range is not averaged
@@ -64,10 +64,10 @@ Public Class DetailRulesTests
 
     <Fact>
     Public Sub StationTextPutsThePlusBeforeTheLastTwoWholeDigits()
-        Assert.Equal("00+05", cEarthwwork.OffsetToStationFormat(5))
-        Assert.Equal("12+34.56", cEarthwwork.OffsetToStationFormat(1234.56))
-        Assert.Equal("11+00(2)", cEarthwwork.OffsetToStationFormat(1100, 0, True, 2))
-        Assert.Equal("", cEarthwwork.OffsetToStationFormat(-1))
+        Assert.Equal("00+05", cEarthwork.OffsetToStationFormat(5))
+        Assert.Equal("12+34.56", cEarthwork.OffsetToStationFormat(1234.56))
+        Assert.Equal("11+00(2)", cEarthwork.OffsetToStationFormat(1100, 0, True, 2))
+        Assert.Equal("", cEarthwork.OffsetToStationFormat(-1))
     End Sub
 
     <Fact>
