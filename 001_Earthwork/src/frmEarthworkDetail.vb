@@ -45,9 +45,9 @@ Public Class frmEarthworkDetail
                                    "\My Documents")
             ' The defaults are passed as "False"/"True" strings. SaveSetting stores
             ' Boolean.ToString, which CBool reads back.
-            allToOne = CBool(GetSetting("EarthworkExpress", "Settings", "AllToOne", CStr(CBool("false"))))
-            expressImport = CBool(GetSetting("EarthworkExpress", "Settings", "ExpressImport", CStr(CBool("true"))))
-            ReturnToDialog = CBool(GetSetting("EarthworkExpress", "Settings", "ReturnToDialog", CStr(CBool("true"))))
+            allToOne = CBool(GetSetting("EarthworkExpress", "Settings", "AllToOne", "False"))
+            expressImport = CBool(GetSetting("EarthworkExpress", "Settings", "ExpressImport", "True"))
+            ReturnToDialog = CBool(GetSetting("EarthworkExpress", "Settings", "ReturnToDialog", "True"))
             .txtReportFileName.Text = ""
             ' Auto open is not persisted. It is checked again every time the form loads.
             .ckAutoOpen.Checked = True
@@ -78,7 +78,6 @@ Public Class frmEarthworkDetail
         Dim SummaryDivisions As SummaryDivisions
         Dim i As Integer
         Dim j As Integer
-        Dim LastSheet As Boolean = False
 
         SummaryDivisions = Earthwork.InitDivisions
         Dim sReportName As String = ""
@@ -150,7 +149,7 @@ Public Class frmEarthworkDetail
                 Me.Show()
             Else
                 Me.isClosing = True
-                LastSheet = EarthworkDetail_End()
+                EarthworkDetail_End()
             End If
         End If
     End Sub

@@ -25,7 +25,7 @@ Public Class frmEarthworkExpress
                                                Environment.GetEnvironmentVariable("USERPROFILE") + "\My Documents")
             ' With no saved setting, this falls back to "False". The value is saved with
             ' Boolean.ToString, so CBool reads it back.
-            allToOne = CBool(GetSetting("EarthworkExpress", "Settings", "AllToOne", CStr(CBool("false"))))
+            allToOne = CBool(GetSetting("EarthworkExpress", "Settings", "AllToOne", "False"))
 
             .txtReportFileName.Text = ""
             .ckAutoOpen.Checked = True
@@ -56,7 +56,6 @@ Public Class frmEarthworkExpress
     Private Sub btnCreate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCreate.Click
         Dim divisions As SummaryDivisions = InitDivisions()
         Dim i, lb, ub As Integer
-        Dim EarthworkOwnsExcel As Boolean = False
         Dim filename As String = ""
 
         If FormCollect() Then
@@ -130,7 +129,7 @@ Public Class frmEarthworkExpress
             ' This marks the form as closing, as Cancel does.
             isClosing = True
 
-            EarthworkOwnsExcel = EarthworkExpress_End()
+            EarthworkExpress_End()
             Exit Sub
         End If
 

@@ -33,11 +33,9 @@ Public Class frmEarthworkSummary
         With Me
             ' With no saved folder, Browse starts in My Documents under the user profile.
             strFolder = GetSetting("EarthworkExpress", "Settings", "FolderName", System.Environment.GetEnvironmentVariable("USERPROFILE") & "\My Documents")
-            ' The defaults go through CBool and CInt and back to text, so a missing setting yields
-            ' "False", "True" or "1".
-            allToOne = CBool(GetSetting("EarthworkExpress", "Settings", "AllToOne", CStr(CBool("false"))))
-            expressImport = CBool(GetSetting("EarthworkExpress", "Settings", "ExpressImport", CStr(CBool("true"))))
-            NumDivisions = CInt(GetSetting("EarthworkExpress", "Settings", "NumDivisions", CStr(CInt("1"))))
+            allToOne = CBool(GetSetting("EarthworkExpress", "Settings", "AllToOne", "False"))
+            expressImport = CBool(GetSetting("EarthworkExpress", "Settings", "ExpressImport", "True"))
+            NumDivisions = CInt(GetSetting("EarthworkExpress", "Settings", "NumDivisions", "1"))
 
             .txtReportFileName.Text = ""
             .ckAutoOpen.Checked = True
