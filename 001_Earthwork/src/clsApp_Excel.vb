@@ -8,7 +8,6 @@ Imports System.Runtime.InteropServices.Marshal
 ''' </summary>
 Public Class clsApp_Excel
     '   require having the .NET programmer's guide for Excel 
-    '   require having the .NET programmer's guide for Excel 
     '       (i.e. Office Dev start menu option)
     '   requires "Microsoft Excel 11.0 Object Library" 
     '       (i.e. Project|Add Reference... |COM|Microsoft Excel 11.0 Object Library)
