@@ -95,14 +95,13 @@ namespace Xsect2Surf
         /// <returns></returns>
 		    public  static byte[][] ChunkStream(System.IO.MemoryStream stream)
     		{
-	    		int chunkSize = (int)System.Math.Ceiling((decimal)stream.Length / MAX_CHUNK_LENGTH);
-                byte[][] chunks = new byte[chunkSize][];
+	    		int totalChunks = (int)System.Math.Ceiling((decimal)stream.Length / MAX_CHUNK_LENGTH);
+                byte[][] chunks = new byte[totalChunks][];
 
 			    stream.Position = 0;
                 int chunkCount = 0;
 			
 			    int remainingBytes = (int) stream.Length;
-                int bytesWritten = 0;
                 while (remainingBytes > 0)
                 {
                     int currentLength = MAX_CHUNK_LENGTH;
@@ -121,7 +120,6 @@ namespace Xsect2Surf
 
                     chunkCount++;
                     remainingBytes -= bytesRead; 
-                    bytesWritten += bytesRead;
 				
 			    }
 			    return chunks;
